@@ -1,0 +1,4 @@
+''' <summary>
+''' Handler signature for events that pass DataGridFormatCellEventArgs for a grid cell.
+''' </summary>
+Public Delegate Sub FormatCellEventHandler(ByVal sender As Object, ByVal e As DataGridFormatCellEventArgs)

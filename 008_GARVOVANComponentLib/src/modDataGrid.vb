@@ -1,0 +1,80 @@
+Imports System.Windows.Forms
+Imports System.Drawing
+Imports System.Data
+
+Module modDataGrid
+
+    ''' <summary>
+    ''' Widens each column to fit its header and the visible row values, plus padding equal to
+    ''' intPadding widths of "M". For example, with intPadding 2 every column gets the width of "MM"
+    ''' added.
+    ''' </summary>
+    Public Sub AutoSizeDataGridColumns( _
+            ByVal dgData As DataGrid, _
+            ByVal strMappingName As String, _
+            ByVal intPadding As Integer)
+        Dim ex1 As New Exception("DataGrid must be databound")
+        Dim ex2 As New Exception("DataSource must be DataSet or DataTable")
+        Dim ex3 As New Exception("Invalid tablename in the DataSet")
+        Dim dc As DataColumn
+        Dim dr As DataRow
+        Dim ds As DataSet = New DataSet
+        Dim dt As DataTable
+        Dim grCurrent As Graphics = Nothing
+        Dim iRows As Integer
+        Dim intWidth As Single
+        Dim ts As New DataGridTableStyle
+        ts.MappingName = strMappingName
+        ' A style is added only when none exists for this mapping name, so repeated calls reuse
+        ' the existing column styles.
+        If Not dgData.TableStyles.Contains(ts.MappingName) Then
+            dgData.TableStyles.Add(ts)
+        End If
+        Dim sizef As SizeF
+        If dgData.DataSource Is Nothing Then Throw ex1
+        If TypeOf (dgData.DataSource) Is DataSet Then
+            ds = CType(dgData.DataSource, DataSet)
+            ' For a DataSet source, DataMember selects the table to measure.
+            dt = ds.Tables(dgData.DataMember)
+        ElseIf TypeOf (dgData.DataSource) Is DataTable Then
+            dt = CType(dgData.DataSource, DataTable)
+        Else
+            Throw ex2
+        End If
+        ' An empty table leaves the column widths unchanged.
+        If dt.Rows.Count > 0 Then
+            Try
+                dgData.BeginInit()
+                dr = dt.Rows(0)
+                grCurrent = dgData.CreateGraphics()
+                sizef = grCurrent.MeasureString(New String("M", intPadding), dgData.Font)
+                intWidth = sizef.Width
+                For Each dc In dt.Columns
+                    Try
+                        sizef = grCurrent.MeasureString(dgData.TableStyles(ts.MappingName).GridColumnStyles(dc.Ordinal).HeaderText, dgData.Font)
+                        dgData.TableStyles(ts.MappingName).GridColumnStyles(dc.Ordinal).Width = (sizef.Width + intWidth)
+                    Catch ex As ArgumentOutOfRangeException
+                        Throw ex3
+                    End Try
+                Next
+                ' Only the visible rows are measured, not the whole table.
+                For iRows = 0 To dgData.VisibleRowCount - 2
+                    For Each dc In dt.Columns
+                        dr = dt.Rows(iRows)
+                        sizef = grCurrent.MeasureString(dr.Item(dc.Ordinal).ToString, dgData.Font)
+                        ' Math.Max keeps the header-based width as a floor, so a column never
+                        ' shrinks below its header.
+                        dgData.TableStyles(0).GridColumnStyles(dc.Ordinal).Width = CInt(Math.Max(sizef.Width + intWidth, dgData.TableStyles(0).GridColumnStyles(dc.Ordinal).Width))
+                    Next
+                Next
+            Catch ex As Exception
+                MsgBox(ex.ToString)
+            Finally
+                ' EndInit pairs with BeginInit even when measuring fails.
+                dgData.EndInit()
+                grCurrent.Dispose()
+            End Try
+        End If
+    End Sub
+
+End Module
