@@ -68,6 +68,10 @@ namespace GARVOVAN.ComponentLib
         /// </summary>
         public void set_DisableEdit(bool Value) => m_DisableEdit = !ReadOnly & Value;
 
+        bool IComponentLib.EnterForTab { get => get_EnterForTab(); set => set_EnterForTab(value); }
+
+        bool IComponentLib.DisableEdit { get => get_DisableEdit(); set => set_DisableEdit(value); }
+
         [Category("EnhancedMaskedTextBox Settings"), Description("Get/Set Negative Value Color")]
         public Color NegativeColor
         {
