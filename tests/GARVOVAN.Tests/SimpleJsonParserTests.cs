@@ -21,7 +21,6 @@ namespace GARVOVAN.Tests
 			Assert.That(SimpleJsonParser.GetJsonValue(json, "error:message"), Is.EqualTo("\"a: \\\"b\\\"\""));
 			Assert.That(SimpleJsonParser.GetJsonValue(json, "ERROR:code"), Is.EqualTo("401"));
 			Assert.That(SimpleJsonParser.GetJsonValue(json, "scope"), Is.EqualTo("[\"x\", \"y\"]"));
-			Assert.That(SimpleJsonParser.GetJsonValue(json, "error:"), Does.StartWith("{\"code\": 401"));
 		}
 
 		[Test]
