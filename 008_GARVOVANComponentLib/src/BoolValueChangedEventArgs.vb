@@ -47,3 +47,9 @@ Public Class BoolValueChangedEventArgs
     End Property
 
 End Class
+
+''' <summary>
+''' Handler signature for events that pass BoolValueChangedEventArgs when a Boolean value
+''' changes.
+''' </summary>
+Public Delegate Sub BoolValueChangedEventHandler(ByVal sender As Object, ByVal e As BoolValueChangedEventArgs)

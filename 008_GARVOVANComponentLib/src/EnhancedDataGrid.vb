@@ -51,7 +51,7 @@ Public Class EnhancedDataGrid
     ''' colours after a rebind.
     ''' </summary>
     Private m_RowColor As New ArrayList, m_TempRowColor As New ArrayList
-    Private m_dts As DataTableCollection = New DataSet().Tables
+    Private m_dts As DataTableCollection = New DataTableCollection
     Private m_hitTestGrid As HitTestInfo
     Private m_objCM As CurrencyManager
     ''' <summary>
@@ -78,8 +78,8 @@ Public Class EnhancedDataGrid
 #End Region
 
 #Region " COMBO_DATE COLUMN "
-    Public DateTimePicker As DateTimePicker
-    Public ComboBox As ComboBox
+    Public DateTimePicker As New DateTimePicker
+    Public ComboBox As New ComboBox
 #End Region
 
     Public DataGridColumnStyles As New ArrayList
@@ -90,7 +90,7 @@ Public Class EnhancedDataGrid
     ''' </summary>
     Private m_CurrentRowColumn As Integer = -1
     Private m_bolOnFirstClick As Boolean = True
-    Public Event CurrentRowViewChanged() Implements IComponentLib.CurrentRowViewChanged
+    Public Event CurrentRowViewChanged(ByVal currentRowView As DataRowView) Implements IComponentLib.CurrentRowViewChanged
     Enum GridFieldType
         grdText = 0
         grdBoolean = 1
@@ -132,7 +132,7 @@ Public Class EnhancedDataGrid
 #Region " PROPERTIES "
 
 #Region " BASE PROPERTIES "
-    Public Sub RaiseValidating(ByRef e As System.ComponentModel.CancelEventArgs)
+    Public Sub RaiseValidating(ByRef e As System.ComponentModel.CancelEventArgs) Implements IComponentLib.RaiseValidating
     End Sub
 #End Region
 
@@ -271,7 +271,7 @@ Public Class EnhancedDataGrid
 
     End Property
 
-    Public Property DisableEdit() As Boolean
+    Public Property DisableEdit() As Boolean Implements IComponentLib.DisableEdit
         Get
             Return m_DisableEdit
         End Get
@@ -280,7 +280,7 @@ Public Class EnhancedDataGrid
         End Set
     End Property
 
-    Public Property EnterForTab() As Boolean
+    Public Property EnterForTab() As Boolean Implements IComponentLib.EnterForTab
         Get
             Return m_EnterForTab
         End Get
@@ -1013,7 +1013,7 @@ Public Class EnhancedDataGrid
         ' The position is updated before the event is raised, so handlers read the current
         ' 1-based position.
         p_GridPositionChanged(Me, New EventArgs)
-        RaiseEvent CurrentRowViewChanged()
+        RaiseEvent CurrentRowViewChanged(GetCurrentRowView())
     End Sub
 
     ''' <summary>This function, when listened to the ListChanged event of the given table's Default Dataview, ...</summary>

@@ -136,7 +136,7 @@ Public Class EnhancedDataGridTableStyle
         btn.Width = 18
         btn.Height = PreferredRowHeight
         btn.BackColor = SystemColors.Control
-        btn.Image = Image.FromFile(Application.StartupPath & "\images\ButtonIcon.ico")
+        btn.Image = Image.FromFile(System.IO.Path.Combine(Application.StartupPath, "images", "ButtonIcon.ico"))
         btn.ImageAlign = ContentAlignment.MiddleCenter
 
         Return btn

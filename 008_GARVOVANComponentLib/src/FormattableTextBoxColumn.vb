@@ -15,7 +15,7 @@ Public Class FormattableTextBoxColumn
         ' that row, and text uses the grid's ForeColor. Otherwise the grid's brushes are used
         ' unchanged.
         If Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean) Then
-            backBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).Item(rowNum), Color))
+            backBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).RowColor(rowNum), Color))
             foreBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid), DataGrid).ForeColor)
         End If
 

@@ -1,4 +1,3 @@
-Imports GARVOVAN.ComponentLib.IComponentLib
 Imports System.ComponentModel
 
 

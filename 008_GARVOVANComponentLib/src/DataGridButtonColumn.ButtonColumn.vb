@@ -1,0 +1,62 @@
+Imports System.Windows.Forms
+
+Partial Public Class DataGridButtonColumn
+
+    ''' <summary>
+    ''' The painting and pressing half of ButtonColumn: each cell is drawn as a button, pressed on
+    ''' MouseDown until tmrRedraw repaints it, and dg_MouseUp raises Click.
+    ''' </summary>
+    Partial Public Class ButtonColumn
+
+        Protected Overrides Sub SetDataGridInColumn(ByVal value As DataGrid)
+            MyBase.SetDataGridInColumn(value)
+            dg = value
+        End Sub
+
+        Protected Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal backBrush As Brush, ByVal foreBrush As Brush, ByVal alignToRight As Boolean)
+            p_JoinGrid()
+            Dim bolPressed As Boolean = tmrRedraw.Enabled AndAlso ptRedraw.X = rowNum AndAlso ptRedraw.Y = intColor
+            p_PaintButton(g, bounds, p_CellText(source, rowNum), bolPressed)
+        End Sub
+
+        Private Sub dg_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles dg.MouseDown
+            p_JoinGrid()
+            Dim ht As DataGrid.HitTestInfo = dg.HitTest(New Point(e.X, e.Y))
+            If ht.Column = intColor And ht.Type = DataGrid.HitTestType.Cell Then
+                rectPaint = dg.GetCellBounds(ht.Row, ht.Column)
+                Dim cm As CurrencyManager = CType(dg.BindingContext(dg.DataSource, dg.DataMember), CurrencyManager)
+                Using g As Graphics = dg.CreateGraphics()
+                    p_PaintButton(g, rectPaint, p_CellText(cm, ht.Row), True)
+                End Using
+                ptRedraw = New Point(ht.Row, ht.Column)
+                tmrRedraw.Enabled = True
+            End If
+        End Sub
+
+        ''' <summary>Joins the grid the column is added to; intColor is the column's index.</summary>
+        Private Sub p_JoinGrid()
+            If Me.DataGridTableStyle Is Nothing Then Return
+            If dg Is Nothing Then dg = Me.DataGridTableStyle.DataGrid
+            intColor = Me.DataGridTableStyle.GridColumnStyles.IndexOf(Me)
+        End Sub
+
+        Private Function p_CellText(ByVal source As CurrencyManager, ByVal rowNum As Integer) As String
+            Dim objValue As Object = GetColumnValueAtRow(source, rowNum)
+            If IsDBNull(objValue) OrElse objValue Is Nothing Then Return NullText
+            If Format <> "" AndAlso TypeOf objValue Is IFormattable Then Return CType(objValue, IFormattable).ToString(Format, FormatInfo)
+            Return objValue.ToString()
+        End Function
+
+        Private Sub p_PaintButton(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal strText As String, ByVal bolPressed As Boolean)
+            Using brBack As New SolidBrush(m_colBack), brFore As New SolidBrush(m_colFore)
+                g.FillRectangle(brBack, bounds)
+                ControlPaint.DrawBorder3D(g, bounds, If(bolPressed, Border3DStyle.Sunken, Border3DStyle.Raised))
+                Dim sf As New StringFormat
+                sf.Alignment = StringAlignment.Center
+                sf.LineAlignment = StringAlignment.Center
+                g.DrawString(strText, fnt, brFore, New RectangleF(bounds.X, bounds.Y, bounds.Width, bounds.Height), sf)
+            End Using
+        End Sub
+    End Class
+
+End Class
