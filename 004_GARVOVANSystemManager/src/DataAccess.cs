@@ -518,6 +518,8 @@ namespace GARVOVAN.SystemManager
 
 		private void p_TransCountIsOne()
 		{
+			if (p_intServerTransactionCount() != 1)
+				throw new Exception("Server transaction count is not one.");
 		}
 
 		private void p_CloseTransaction()
