@@ -1,0 +1,147 @@
+using System;
+using System.Windows.Forms;
+using GARVOVAN.ComponentLib;
+using NUnit.Framework;
+
+namespace GARVOVAN.Tests
+{
+	public class EnhancedControlsTests
+	{
+		Form m_frm;
+
+		[TearDown]
+		public void TearDown()
+		{
+			if (m_frm != null) m_frm.Close();
+			m_frm = null;
+		}
+
+		[Test]
+		public void MaskedTextBoxMovesOnSelectsAllAndDisablesEdit()
+		{
+			EnhancedMaskedTextBox txt = new EnhancedMaskedTextBox { Text = "ABC-123", ToolTipText = " hint " };
+			TextBox txtNext = new TextBox();
+			m_frm = Ui.Host(txt, txtNext);
+			Assert.That(txt.ToolTipText, Is.EqualTo("hint"));
+			Assert.That(Ui.PressEnter(txt), Is.SameAs(txtNext));
+
+			Ui.InLoop(() => txt.Focus(), () => { });
+			Assert.That(txt.SelectionStart, Is.EqualTo(0));
+			Assert.That(txt.SelectionLength, Is.EqualTo(txt.Text.Length));
+
+			IComponentLib lib = txt;
+			lib.DisableEdit = true;
+			Assert.That(Ui.Raise(txt, "OnKeyPress", new KeyPressEventArgs('a')).Handled, Is.True);
+			Assert.That(Ui.Raise(txt, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.True);
+			txt.ReadOnly = true;
+			lib.DisableEdit = true;
+			Assert.That(txt.get_DisableEdit(), Is.False);
+		}
+
+		[Test]
+		public void ComboBoxAutoFillsAndReportsTextNotFound()
+		{
+			EnhancedComboBox cbo = new EnhancedComboBox();
+			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
+			TextBox txtNext = new TextBox();
+			m_frm = Ui.Host(cbo, txtNext);
+			string strNotFound = null;
+			cbo.NotFounded += s => strNotFound = s;
+
+			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.B));
+			cbo.Text = "ba";
+			Assert.That(cbo.Text, Is.EqualTo("Banana"));
+			Assert.That(cbo.SelectionStart, Is.EqualTo(2));
+			Assert.That(cbo.SelectionLength, Is.EqualTo(4));
+
+			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Back));
+			cbo.Text = "Cherry";
+			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Return));
+			Assert.That(strNotFound, Is.EqualTo("Cherry"));
+
+			Assert.That(Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.True);
+			cbo.DisableDELKey = false;
+			Assert.That(Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.False);
+
+			cbo.Text = "Apple";
+			Assert.That(Ui.PressEnter(cbo), Is.SameAs(txtNext));
+			cbo.EnterForTab = false;
+			Assert.That(Ui.PressEnter(cbo), Is.SameAs(cbo));
+		}
+
+		[Test]
+		public void ComboBoxKeepsFocusOnLeaveUntilTextIsAnItem()
+		{
+			EnhancedComboBox cbo = new EnhancedComboBox();
+			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
+			TextBox txtNext = new TextBox();
+			m_frm = Ui.Host(cbo, txtNext);
+
+			// Leave is raised once the focus is already on the next box, where Focus can take it back.
+			cbo.Text = "Cherry";
+			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Assert.That(m_frm.ActiveControl, Is.SameAs(cbo));
+			cbo.Text = "";
+			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Assert.That(m_frm.ActiveControl, Is.SameAs(txtNext));
+			cbo.EmptyStringEnable = false;
+			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Assert.That(m_frm.ActiveControl, Is.SameAs(cbo));
+		}
+
+		[Test]
+		public void ComboBoxDisableEditPutsBackTheIndexTakenOnFocus()
+		{
+			EnhancedComboBox cbo = new EnhancedComboBox();
+			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
+			m_frm = Ui.Host(cbo, new TextBox());
+			cbo.DisableEdit = true;
+			Assert.That(cbo.DropDownStyle, Is.EqualTo(ComboBoxStyle.Simple));
+			cbo.SelectedIndex = 0;
+			Ui.InLoop(() => m_frm.Controls[1].Focus(), () => cbo.Focus(), () => { });
+			Assert.That(cbo.m_intLastIndex, Is.EqualTo(0));
+			cbo.SelectedIndex = 1;
+			Ui.Raise(cbo, "OnSelectionChangeCommitted", EventArgs.Empty);
+			Assert.That(cbo.SelectedIndex, Is.EqualTo(0));
+			Assert.That(Ui.Raise(cbo, "OnKeyPress", new KeyPressEventArgs('x')).Handled, Is.True);
+		}
+
+		[Test]
+		public void CheckBoxTogglesUnlessDisabledAndMovesOnWithEnter()
+		{
+			EnhancedCheckBox chk = new EnhancedCheckBox();
+			TextBox txtNext = new TextBox();
+			m_frm = Ui.Host(chk, txtNext);
+			Ui.Raise(chk, "OnClick", EventArgs.Empty);
+			Assert.That(chk.Checked, Is.True);
+			chk.DisableEdit = true;
+			Ui.Raise(chk, "OnClick", EventArgs.Empty);
+			Assert.That(chk.Checked, Is.True);
+			Assert.That(Ui.Raise(chk, "OnKeyPress", new KeyPressEventArgs(' ')).Handled, Is.True);
+			Assert.That(Ui.PressEnter(chk), Is.SameAs(txtNext));
+		}
+
+		[Test]
+		public void DateTimePickerShowsDefaultFormatAndRestoresDateWhenEditIsDisabled()
+		{
+			EnhancedDateTimePicker dtp = new EnhancedDateTimePicker();
+			TextBox txtNext = new TextBox();
+			m_frm = Ui.Host(dtp, txtNext);
+			Assert.That(dtp.Format, Is.EqualTo(DateTimePickerFormat.Custom));
+			Assert.That(dtp.CustomFormat, Is.EqualTo("dd-MMM-yyyy"));
+
+			dtp.Value = new DateTime(2024, 3, 5);
+			dtp.DisableEdit = true;
+			Ui.InLoop(() => dtp.Focus(), () => { });
+			dtp.Value = new DateTime(2025, 1, 1);
+			Ui.Raise(dtp, "OnCloseUp", EventArgs.Empty);
+			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2024, 3, 5)));
+
+			dtp.DisableEdit = false;
+			dtp.Value = new DateTime(2025, 1, 1);
+			Ui.Raise(dtp, "OnCloseUp", EventArgs.Empty);
+			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2025, 1, 1)));
+			Assert.That(Ui.PressEnter(dtp), Is.SameAs(txtNext));
+		}
+	}
+}

@@ -1,0 +1,125 @@
+using System;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.InteropServices;
+using System.Windows.Forms;
+
+namespace GARVOVAN.Tests
+{
+	/// <summary>Hosts controls on a shown form, raises their protected On* events and answers modal boxes.</summary>
+	public static class Ui
+	{
+		public static Form Host(params Control[] controls)
+		{
+			Form frm = new Form();
+			foreach (Control ctl in controls)
+			{
+				ctl.Top = frm.Controls.Count * 30;
+				frm.Controls.Add(ctl);
+			}
+			frm.Show();
+			Activate(frm);
+			return frm;
+		}
+
+		[DllImport("libX11")] static extern IntPtr XOpenDisplay(IntPtr name);
+		[DllImport("libX11")] static extern IntPtr XDefaultRootWindow(IntPtr display);
+		[DllImport("libX11")] static extern IntPtr XInternAtom(IntPtr display, string name, bool onlyIfExists);
+		[DllImport("libX11")] static extern int XChangeProperty(IntPtr display, IntPtr window, IntPtr property, IntPtr type, int format, int mode, ref IntPtr data, int count);
+		[DllImport("libX11")] static extern int XFlush(IntPtr display);
+		static IntPtr s_display;
+
+		/// <summary>
+		/// Xvfb runs no window manager, so nothing names the active window, and Mono's SendKeys
+		/// sends its keys to that window: the test names it on the root window as a manager would.
+		/// </summary>
+		public static void Activate(Form frm)
+		{
+			if (s_display == IntPtr.Zero) s_display = XOpenDisplay(IntPtr.Zero);
+			IntPtr window = frm.Handle;
+			XChangeProperty(s_display, XDefaultRootWindow(s_display), XInternAtom(s_display, "_NET_ACTIVE_WINDOW", false), (IntPtr)33, 32, 0, ref window, 1);
+			XFlush(s_display);
+			Pump();
+		}
+
+		public static void Pump()
+		{
+			for (int i = 0; i < 5; i++)
+				Application.DoEvents();
+		}
+
+		public static T Raise<T>(Control ctl, string strMethod, T e) where T : EventArgs
+		{
+			Type type = ctl.GetType();
+			MethodInfo method = null;
+			while (method == null)
+			{
+				method = type.GetMethod(strMethod, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.DeclaredOnly);
+				type = type.BaseType;
+			}
+			method.Invoke(ctl, new object[] { e });
+			return e;
+		}
+
+		/// <summary>
+		/// Runs each step from a timer inside a real message loop (Application.DoEvents skips the
+		/// dialog-key processing that moves focus on Tab), then leaves the loop; a step's exception
+		/// is thrown again after it.
+		/// </summary>
+		public static void InLoop(params Action[] steps)
+		{
+			int intStep = 0;
+			Exception exStep = null;
+			ApplicationContext ctx = new ApplicationContext();
+			Timer tmr = new Timer { Interval = 50 };
+			tmr.Tick += (s, e) =>
+			{
+				try
+				{
+					if (intStep < steps.Length && exStep == null) { steps[intStep++](); return; }
+				}
+				catch (Exception ex) { exStep = ex; }
+				tmr.Stop();
+				ctx.ExitThread();
+			};
+			tmr.Start();
+			Application.Run(ctx);
+			tmr.Dispose();
+			if (exStep != null) throw new TargetInvocationException(exStep);
+		}
+
+		/// <summary>Presses Enter in a control and says which control has the focus after.</summary>
+		public static Control PressEnter(Control ctl)
+		{
+			InLoop(() => ctl.Focus(),
+				() => { Raise(ctl, "OnKeyDown", new KeyEventArgs(Keys.Return)); Raise(ctl, "OnKeyPress", new KeyPressEventArgs('\r')); },
+				() => { });
+			return ctl.FindForm().ActiveControl;
+		}
+
+		/// <summary>Runs show (which opens a modal box), hands the box to inspect, then closes it with result.</summary>
+		public static void AnswerModal(Action show, Action<Form> inspect, DialogResult result)
+		{
+			Form frmSeen = null;
+			Timer tmr = new Timer { Interval = 100 };
+			tmr.Tick += (s, e) =>
+			{
+				Form frm = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal);
+				if (frm == null) return;
+				tmr.Stop();
+				frmSeen = frm;
+				try { inspect(frm); }
+				finally { frm.DialogResult = result; }
+			};
+			tmr.Start();
+			try { show(); }
+			finally { tmr.Dispose(); }
+			NUnit.Framework.Assert.That(frmSeen, NUnit.Framework.Is.Not.Null, "no modal box was shown");
+		}
+
+		public static object Field(object obj, string strName)
+		{
+			return obj.GetType().GetField(strName, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(obj);
+		}
+	}
+}
