@@ -1,0 +1,125 @@
+Public Class EnhancedDataGridColumnTests
+    Private m_frm As Form
+    Private m_grid As EnhancedDataGrid
+
+    <SetUp> Public Sub SetUp()
+        m_grid = New EnhancedDataGrid With {.Width = 600, .Height = 300}
+        m_frm = Ui.Host(m_grid)
+    End Sub
+
+    <TearDown> Public Sub TearDown()
+        m_frm.Close()
+    End Sub
+
+    Private Shared Function MakeTable() As DataTable
+        Dim dt As New DataTable()
+        dt.Columns.Add("Code", GetType(String))
+        dt.Columns.Add("Price", GetType(Decimal))
+        dt.Columns.Add("Sold", GetType(DateTime))
+        dt.Columns.Add("Paid", GetType(Boolean))
+        dt.Columns.Add("Status", GetType(String))
+        dt.Rows.Add("A", 1234.5D, New DateTime(2024, 3, 5), False, "Open")
+        dt.Rows.Add("B", 2D, New DateTime(2024, 3, 6), True, "Closed")
+        Return dt
+    End Function
+
+    <Test> Public Sub CreateAutoColumnMakesBooleanTextDateAndLookupColumns()
+        Dim dt As DataTable = MakeTable()
+        dt.TableName = "Sales"
+        Dim dtStatus As New DataTable("Status")
+        dtStatus.Columns.Add("Value", GetType(String))
+        dtStatus.Columns.Add("Text", GetType(String))
+        dtStatus.Rows.Add("Open", "Open order")
+        m_grid.DataSource = dt
+        m_grid.CreateAutoColumn(dtStatus)
+
+        Dim cols As GridColumnStylesCollection = m_grid.TableStyles("Sales").GridColumnStyles
+        Assert.AreEqual(5, cols.Count)
+        Assert.IsInstanceOf(Of DataGridBoolColumn)(cols("Paid"))
+        Assert.IsInstanceOf(Of DataGridTextBoxColumn)(cols("Code"))
+        Assert.IsTrue(CType(cols("Sold"), DataGridTextBoxColumn).TextBox.Controls.Contains(m_grid.DateTimePicker))
+        Assert.IsTrue(CType(cols("Status"), DataGridTextBoxColumn).TextBox.Controls.Contains(m_grid.ComboBox))
+        Assert.AreSame(dtStatus, m_grid.ComboBox.DataSource)
+        Assert.AreEqual("Text", m_grid.ComboBox.DisplayMember)
+    End Sub
+
+    <Test> Public Sub ColumnStylesAreFormattedHiddenAndUnhidden()
+        Dim dt As DataTable = MakeTable()
+        m_grid.DataSource = dt
+        m_grid.NumberOfDecimalPlaces = enumNumberOfDecimalPlaces.Three
+        Dim lstStyles As New ArrayList From {
+            m_grid.DataGridColumnStyle("Code", "Code", 150),
+            m_grid.DataGridColumnStyle("Price", "Price", 150),
+            m_grid.DataGridColumnStyle("Sold", "Sold", 150),
+            m_grid.DataGridColumnStyle("Paid", "Paid", 60, FieldType:=EnhancedDataGrid.GridFieldType.grdBoolean),
+            m_grid.DataGridColumnStyle("Status", "Status", 90, FieldType:=EnhancedDataGrid.GridFieldType.grdComboBox, objCombo:=New Object() {"Open", "Closed"})}
+        m_grid.ApplyColumnStyleSetting(lstStyles)
+
+        Dim cols As GridColumnStylesCollection = m_grid.TableStyles(0).GridColumnStyles
+        Assert.AreEqual("#,####0.000", CType(cols(1), FormattableTextBoxColumn).Format)
+        Assert.AreEqual("Price|", cols(1).HeaderText)
+        Assert.AreEqual(HorizontalAlignment.Right, cols(1).Alignment)
+        Assert.AreEqual("dd-MMM-yyyy", CType(cols(2), FormattableTextBoxColumn).Format)
+        Assert.AreEqual(75, cols(2).Width)
+        Assert.IsInstanceOf(Of ClickableBooleanColumn)(cols(3))
+        Assert.AreEqual(2, CType(cols(4), DataGridComboBoxColumn).ColumnComboBox.Items.Count)
+        Assert.AreEqual(Color.Gainsboro, m_grid.TableStyles(0).AlternatingBackColor)
+
+        Member(m_grid, "m_strColSelected", "Code")
+        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
+        Assert.AreEqual(0, cols(0).Width)
+        Assert.AreEqual("", cols(0).HeaderText)
+        Dim mnuUnhide As MenuItem = CType(Member(m_grid, "cmnMnuItmUnhide"), MenuItem)
+        Assert.IsTrue(mnuUnhide.Enabled)
+        Assert.AreEqual(New String() {"ALL", "-", "Code"}, mnuUnhide.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray())
+        mnuUnhide.MenuItems(2).PerformClick()
+        Assert.AreEqual(150, cols(0).Width)
+        Assert.AreEqual("Code", cols(0).HeaderText)
+        Assert.IsFalse(mnuUnhide.Enabled)
+
+        Member(m_grid, "m_strColSelected", "Price")
+        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
+        Member(m_grid, "m_strColSelected", "Sold")
+        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
+        mnuUnhide.MenuItems(0).PerformClick()
+        Assert.AreEqual(150, cols(1).Width)
+        Assert.AreEqual(75, cols(2).Width)
+
+        m_grid.AutoAdjustColumnWidth = True
+        m_grid.Width = 1200
+        Assert.AreEqual(300, cols(0).Width)
+    End Sub
+
+    <Test> Public Sub SingleClickTogglesBooleanCell()
+        Dim dt As DataTable = MakeTable()
+        m_grid.SingleClickForBooleanColumn = True
+        m_grid.DataSource = dt
+        m_grid.AllowDelete = True
+        m_grid.ApplyColumnStyleSetting(New ArrayList From {
+            m_grid.DataGridColumnStyle("Code", "Code", 100, IsReadOnly:=False),
+            m_grid.DataGridColumnStyle("Paid", "Paid", 60, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdBoolean)})
+        Member(m_grid, "m_bolOnFirstClick", False)
+        Ui.Pump()
+        m_grid.CurrentCell = New DataGridCell(1, 1)
+        Dim rect As Rectangle = m_grid.GetCellBounds(1, 1)
+        Cursor.Position = m_grid.PointToScreen(New Point(rect.X + rect.Width \ 2, rect.Y + rect.Height \ 2))
+        Ui.Raise(m_grid, "OnClick", EventArgs.Empty)
+        Assert.IsFalse(CBool(dt.Rows(1)("Paid")))
+    End Sub
+
+    <Test> Public Sub RowColorPaintsRowsWhenAutoRowColorIsOff()
+        Dim dt As DataTable = MakeTable()
+        m_grid.AutoRowColor = False
+        m_grid.DataSource = dt
+        m_grid.ApplyColumnStyleSetting(New ArrayList From {m_grid.DataGridColumnStyle("Code", "Code", 100)})
+        m_grid.RowColor(1) = Color.Red
+        Assert.AreEqual(Color.Red, m_grid(1))
+        Ui.Pump()
+        Dim rect As Rectangle = m_grid.GetCellBounds(1, 0)
+        Using bmp As New Bitmap(m_grid.Width, m_grid.Height)
+            m_grid.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
+            Assert.AreEqual(Color.Red.ToArgb(), bmp.GetPixel(rect.Right - 3, rect.Bottom - 3).ToArgb())
+            Assert.AreNotEqual(Color.Red.ToArgb(), bmp.GetPixel(rect.Right - 3, m_grid.GetCellBounds(0, 0).Bottom - 3).ToArgb())
+        End Using
+    End Sub
+End Class

@@ -1,0 +1,102 @@
+Imports System.Reflection
+
+''' <summary>Hosts controls on a shown form, raises their protected On* events, reads private members and answers modal forms.</summary>
+Public Module Ui
+    Public Function Host(ByVal ParamArray controls() As Control) As Form
+        Dim frm As New Form With {.Width = 700, .Height = 500}
+        For Each ctl As Control In controls
+            frm.Controls.Add(ctl)
+        Next
+        frm.Show()
+        Pump()
+        Return frm
+    End Function
+
+    Public Sub Pump()
+        For i As Integer = 1 To 5
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Public Function Raise(Of T As EventArgs)(ByVal target As Object, ByVal strMethod As String, ByVal e As T) As T
+        Dim type As Type = target.GetType()
+        Dim method As MethodInfo = Nothing
+        While method Is Nothing
+            method = type.GetMethod(strMethod, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            type = type.BaseType
+        End While
+        method.Invoke(target, New Object() {e})
+        Return e
+    End Function
+
+    ''' <summary>A private field or property of target, by name; with a value, sets it first.</summary>
+    Public Function Member(ByVal target As Object, ByVal strName As String, Optional ByVal value As Object = Nothing) As Object
+        Dim type As Type = target.GetType()
+        While type IsNot Nothing
+            Dim fld As FieldInfo = type.GetField(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If fld IsNot Nothing Then
+                If value IsNot Nothing Then fld.SetValue(target, value)
+                Return fld.GetValue(target)
+            End If
+            Dim prop As PropertyInfo = type.GetProperty(strName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.DeclaredOnly)
+            If prop IsNot Nothing AndAlso prop.GetIndexParameters().Length = 0 Then
+                If value IsNot Nothing Then prop.SetValue(target, value, Nothing)
+                Return prop.GetValue(target, Nothing)
+            End If
+            type = type.BaseType
+        End While
+        Return Nothing
+    End Function
+
+    ''' <summary>Runs each step from a timer inside a real message loop, then leaves it; a step's exception is thrown again after.</summary>
+    Public Sub InLoop(ByVal ParamArray steps() As Action)
+        Dim intStep As Integer = 0
+        Dim exStep As Exception = Nothing
+        Dim ctx As New ApplicationContext()
+        Dim tmr As New Timer With {.Interval = 50}
+        AddHandler tmr.Tick, Sub()
+                                 Try
+                                     If intStep < steps.Length AndAlso exStep Is Nothing Then
+                                         intStep += 1
+                                         steps(intStep - 1)()
+                                         Return
+                                     End If
+                                 Catch ex As Exception
+                                     exStep = ex
+                                 End Try
+                                 tmr.Stop()
+                                 ctx.ExitThread()
+                             End Sub
+        tmr.Start()
+        Application.Run(ctx)
+        tmr.Dispose()
+        If exStep IsNot Nothing Then Throw New TargetInvocationException(exStep)
+    End Sub
+
+    ''' <summary>Runs show, which opens a modal form; once it is up, act runs on it (and should close it).</summary>
+    Public Sub WithModal(ByVal show As Action, ByVal act As Action(Of Form))
+        Dim frmSeen As Form = Nothing
+        Dim exAct As Exception = Nothing
+        Dim tmr As New Timer With {.Interval = 100}
+        AddHandler tmr.Tick, Sub()
+                                 Dim frm As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+                                 If frm Is Nothing Then Return
+                                 tmr.Stop()
+                                 frmSeen = frm
+                                 Try
+                                     act(frm)
+                                 Catch ex As Exception
+                                     exAct = ex
+                                     frm.DialogResult = DialogResult.Cancel
+                                 End Try
+                             End Sub
+        tmr.Start()
+        Try
+            show()
+        Finally
+            tmr.Dispose()
+        End Try
+        If exAct IsNot Nothing Then Throw New TargetInvocationException(exAct)
+        Assert.IsNotNull(frmSeen, "no modal form was shown")
+    End Sub
+End Module
