@@ -315,6 +315,7 @@ Public Class EnhancedDataGrid2
             For Each objColumnStyle In objTableStyle.GridColumnStyles
 
                 Dim p_DataTable As DataTable = CType(DataSource, DataView).Table
+                If TypeOf objColumnStyle Is EnhancedDataGridTextColumn Then AddHandler CType(objColumnStyle, EnhancedDataGridTextColumn).TextBox.GotFocus, AddressOf p_TextBoxGotFocus
                 Dim p_DataType As Type = p_DataTable.Columns(objColumnStyle.MappingName).DataType
                 objColumnStyle.HeaderText = objColumnStyle.HeaderText.Trim
 

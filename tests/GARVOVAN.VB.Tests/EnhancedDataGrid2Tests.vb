@@ -1,0 +1,148 @@
+Imports System.Reflection
+
+Public Class EnhancedDataGrid2Tests
+    Private m_frm As Form
+    Private m_grid As EnhancedDataGrid2
+    Private m_dt As DataTable
+    Private m_dv As DataView
+    Private m_style As EnhancedDataGridTableStyle
+
+    <SetUp> Public Sub SetUp()
+        m_dt = New DataTable("Lines")
+        m_dt.Columns.Add("Item", GetType(String))
+        m_dt.Columns.Add("Qty", GetType(Integer))
+        m_dt.Columns.Add("Price", GetType(Decimal))
+        m_dt.Columns.Add("Due", GetType(DateTime))
+        m_dt.Columns.Add("Taxed", GetType(Boolean))
+        m_dt.Columns.Add("Unit", GetType(String))
+        m_dt.Rows.Add("Bolt", 2, 1.5D, New DateTime(2024, 3, 5), True, "pcs")
+        m_dt.Rows.Add("Nut", 5, 0.25D, New DateTime(2024, 3, 6), False, "box")
+        m_dt.AcceptChanges()
+        m_dv = New DataView(m_dt)
+
+        m_grid = New EnhancedDataGrid2 With {.Width = 650, .Height = 300}
+        m_frm = Ui.Host(m_grid)
+        m_grid.DataSource = m_dv
+        m_style = New EnhancedDataGridTableStyle()
+        m_style.MappingName = "Lines"
+        m_style.AddColumnStyle("Item", "Item", 80, colType:=EnhancedDataGridTableStyle.enumType.grdDropDown)
+        m_style.AddColumnStyle("Qty", "Qty ", 50)
+        m_style.AddColumnStyle("Price", "Price", 80)
+        m_style.AddColumnStyle("Due", "Due", 100, colType:=EnhancedDataGridTableStyle.enumType.grdDate)
+        m_style.AddColumnStyle("Taxed", "Taxed", 50, colType:=EnhancedDataGridTableStyle.enumType.grdBoolean)
+        m_style.AddColumnStyle("Unit", "Unit", 80, colType:=EnhancedDataGridTableStyle.enumType.grdComboBox)
+        m_grid.AddTableStyle(m_style)
+        Ui.Pump()
+    End Sub
+
+    <TearDown> Public Sub TearDown()
+        m_frm.Close()
+    End Sub
+
+    Private Function Key(ByVal keyData As Keys) As Boolean
+        Dim args() As Object = {Message.Create(m_grid.Handle, &H100, IntPtr.Zero, IntPtr.Zero), keyData}
+        Return CBool(GetType(EnhancedDataGrid2).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m_grid, args))
+    End Function
+
+    Private Function Column(ByVal intIndex As Integer) As EnhancedDataGridTextColumn
+        Return CType(m_style.GridColumnStyles(intIndex), EnhancedDataGridTextColumn)
+    End Function
+
+    <Test> Public Sub AddTableStyleFormatsColumnsAndAddColumnStyleMakesEachType()
+        Assert.AreEqual("#,####0.000", Column(2).Format)
+        Assert.AreEqual("Price|", Column(2).HeaderText)
+        Assert.AreEqual("Qty|", Column(1).HeaderText)
+        Assert.AreEqual(HorizontalAlignment.Right, Column(1).Alignment)
+        Assert.AreEqual("dd-MMM-yyyy", Column(3).Format)
+        Assert.IsTrue(m_style.RowHeadersVisible)
+        Assert.IsInstanceOf(Of DataGridBoolColumn)(m_style.GridColumnStyles(4))
+        Assert.IsInstanceOf(Of MyButton)(Column(0).TextBox.Controls(0))
+        Assert.AreEqual(CharacterCasing.Upper, Column(0).TextBox.CharacterCasing)
+        Assert.IsInstanceOf(Of MyButton)(Column(3).TextBox.Controls(0))
+        Assert.IsInstanceOf(Of MyButton)(Column(5).TextBox.Controls(0))
+        Assert.AreEqual(0, Column(1).TextBox.Controls.Count)
+        Assert.AreSame(Column(2), m_style.GetDataGridColumnStyle("price"))
+    End Sub
+
+    <Test> Public Sub ShortcutsAddAndDeleteRowsAndRaiseEvents()
+        Dim lstEvents As New List(Of String)
+        AddHandler m_grid.RowColumnDeleted, Sub() lstEvents.Add("deleted")
+        Dim bolCancel As Boolean = True
+        AddHandler m_grid.RowColumnDeleting, Sub(e) e.Cancel = bolCancel
+
+        Assert.IsTrue(Key(Keys.Control Or Keys.N))
+        Assert.AreEqual(3, m_dv.Count)
+        Assert.IsTrue(m_dv(2).IsNew)
+        m_dv(2).CancelEdit()
+
+        m_grid.CurrentCell = New DataGridCell(0, 1)
+        Key(Keys.Control Or Keys.Delete)
+        Assert.AreEqual(2, m_dt.Rows.Count)
+        bolCancel = False
+        Assert.IsTrue(Key(Keys.Control Or Keys.Delete))
+        Assert.AreEqual(1, m_dt.Rows.Count)
+        Assert.AreEqual("Nut", m_dt.Rows(0)("Item"))
+        Assert.AreEqual(New String() {"deleted"}, lstEvents.ToArray())
+        Assert.IsFalse(m_dv.AllowDelete)
+
+        Key(Keys.Delete)
+        Assert.IsFalse(m_dv.AllowDelete)
+        Dim rectRow As Rectangle = m_grid.GetCellBounds(0, 0)
+        Ui.Raise(m_grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 3, rectRow.Y + 3, 0))
+        Key(Keys.Delete)
+        Assert.IsTrue(m_dv.AllowDelete)
+    End Sub
+
+    <Test> Public Sub DecimalsAreRoundedToTheColumnFormatAndChangesRaised()
+        Dim lstEvents As New List(Of String)
+        AddHandler m_grid.DataColumnChanging, Sub(t, e) lstEvents.Add("changing " & e.Column.ColumnName)
+        AddHandler m_grid.DataColumnChanged, Sub(t, e) lstEvents.Add("changed " & e.Column.ColumnName)
+        AddHandler m_grid.RowColumnChanging, Sub(t, e) lstEvents.Add("row " & e.Action.ToString())
+        m_grid.CurrentCell = New DataGridCell(0, 2)
+        m_dv(0)("Price") = 2.34567D
+        Assert.AreEqual(2.346D, m_dt.Rows(0)("Price"))
+        m_dv(0).EndEdit()
+        CollectionAssert.IsSubsetOf(New String() {"changing Price", "changed Price", "row Change"}, lstEvents)
+    End Sub
+
+    <Test> Public Sub NumericCellIsEditedInGeneralForm()
+        m_dv(0)("Price") = 1234.5D
+        m_dv(0).EndEdit()
+        m_dv(0).BeginEdit()
+        m_grid.CurrentCell = New DataGridCell(0, 2)
+        Column(2).TextBox.Text = "1,234.500"
+        Ui.Raise(Column(2).TextBox, "OnGotFocus", EventArgs.Empty)
+        Assert.AreEqual(1234.5.ToString("G"), Column(2).TextBox.Text)
+    End Sub
+
+    <Test> Public Sub ComboAndDateButtonsPutThePickInTheCell()
+        AddHandler Column(5).BeforeClick, Sub(col)
+                                              Dim dtUnits As New DataTable()
+                                              dtUnits.Columns.Add("Unit")
+                                              dtUnits.Rows.Add("pcs")
+                                              dtUnits.Rows.Add("kg")
+                                              col.DataSource = dtUnits
+                                          End Sub
+        m_grid.CurrentCell = New DataGridCell(0, 5)
+        Ui.Pump()
+        CType(Column(5).TextBox.Controls(0), MyButton).PerformClick()
+        Dim frmCombo As frmDataGridComboBox = Application.OpenForms.OfType(Of frmDataGridComboBox)().Single()
+        Dim lstBox As ListBox = CType(Member(frmCombo, "lstBox"), ListBox)
+        lstBox.SelectedIndex = 1
+        Ui.Raise(lstBox, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.AreEqual("kg", m_dv(0)("Unit"))
+        Assert.IsFalse(frmCombo.Visible)
+        frmCombo.Close()
+
+        m_grid.CurrentCell = New DataGridCell(1, 3)
+        Ui.Pump()
+        Column(3).TextBox.Text = "06-Mar-2024"
+        CType(Column(3).TextBox.Controls(0), MyButton).PerformClick()
+        Dim frmDate As frmDataGridDatePicker = Application.OpenForms.OfType(Of frmDataGridDatePicker)().Single()
+        Dim mCal As MonthCalendar = CType(Member(frmDate, "mCal"), MonthCalendar)
+        Assert.AreEqual(New DateTime(2024, 3, 6), mCal.SelectionStart)
+        Ui.Raise(mCal, "OnDateSelected", New DateRangeEventArgs(New DateTime(2024, 4, 1), New DateTime(2024, 4, 1)))
+        Assert.AreEqual(New DateTime(2024, 4, 1), m_dv(1)("Due"))
+        frmDate.Close()
+    End Sub
+End Class
