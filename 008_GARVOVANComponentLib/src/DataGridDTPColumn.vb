@@ -115,7 +115,7 @@ Public Class DataGridDTPColumn
         ColumnDTP.CustomFormat = CustomFormatCalenderDG
 
         ' Throws if the cell text is not a date; DBNull cells arrive as today's date.
-        ColumnDTP.Text = Convert.ToDateTime(Me.TextBox.Text, myCIintl)
+        ColumnDTP.Value = Convert.ToDateTime(Me.TextBox.Text, myCIintl)
         Me.TextBox.Visible = False
         ColumnDTP.Visible = True
 
