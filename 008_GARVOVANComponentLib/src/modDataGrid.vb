@@ -5,6 +5,40 @@ Imports System.Data
 Module modDataGrid
 
     ''' <summary>
+    ''' Go To Main of the grid and tree pop-ups: opens the form whose full type name is
+    ''' m_strMainForm as an MDI child of m_objParentForm.
+    ''' </summary>
+    Friend Sub ShowMainForm(ByVal m_strMainForm As String, ByVal m_objParentForm As Form)
+        Dim aFieldInfo() As Reflection.FieldInfo
+        Dim asmblyDll As System.Reflection.Assembly
+        Dim objFormName As Object
+        Dim strAsmblyName As String
+        Dim intIdx As Integer
+        Try
+            ' m_strMainForm is a full type name whose first segment names the assembly, so
+            ' "Abc.frmX" loads assembly "Abc".
+            strAsmblyName = m_strMainForm.Split(CChar("."))(0)
+            asmblyDll = System.Reflection.Assembly.Load(strAsmblyName)
+            objFormName = asmblyDll.CreateInstance(m_strMainForm)
+            aFieldInfo = objFormName.GetType.GetFields()
+            For intIdx = 0 To aFieldInfo.Length - 1
+                ' The new form receives its own type name in a public field strFormAssemblyName,
+                ' if it declares one.
+                If aFieldInfo(intIdx).Name = "strFormAssemblyName" Then
+                    aFieldInfo(intIdx).SetValue(objFormName, m_strMainForm)
+                    Exit For
+                End If
+            Next intIdx
+            ' This is late-bound, and m_objParentForm must be an MDI container for MdiParent to be
+            ' accepted.
+            objFormName.MdiParent = m_objParentForm
+            objFormName.Show()
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Widens each column to fit its header and the visible row values, plus padding equal to
     ''' intPadding widths of "M". For example, with intPadding 2 every column gets the width of "MM"
     ''' added.

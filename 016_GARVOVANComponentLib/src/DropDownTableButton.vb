@@ -56,6 +56,28 @@ Public Class DropDownTableButton
         TreeView = 1
     End Enum
 
+    ''' <summary>
+    ''' Builds the button and both pop-ups, with the defaults the DefaultValue attributes state.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        m_objfrmDataGrid = New frmDataGrid(Me)
+        m_objfrmTreeView = New frmTreeView(Me)
+        m_strText = String.Empty
+        m_bolShowImage = True
+        m_imgDefaultImage = btn.Image
+        DataGridSize = New Size(400, 222)
+        ColumnName = "ID,Description"
+        ColumnSize = "100,200"
+        FullRowSelect = True
+        Maximized = True
+        SearchIndex = 1
+        ShowTextBoxSearch = True
+        ShowButtonExpandAll = True
+        ShowButtonCollapseAll = True
+        Type = enumDropDownType.GridView
+    End Sub
+
     Sub RaiseValidating(ByRef e As System.ComponentModel.CancelEventArgs) Implements IComponentLib.RaiseValidating
 
     End Sub

@@ -874,7 +874,7 @@ Public Class frmDataGrid
     End Sub
     Private Sub cmnMnuItmGoToMainTable_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnMnuItmGoToMainTable.Click
         Try
-            btnGoToMain.PerformClick()
+            btnGoToMain_Click(sender, e)
         Catch ex As Exception
             Throw ex
         End Try
@@ -912,13 +912,14 @@ Public Class frmDataGrid
     Private Sub btnGoToMain_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnGoToMain.Click
         Try
             Me.Visible = False
+            ShowMainForm(m_strMainForm, m_objParentForm)
         Catch ex As Exception
             Throw ex
         End Try
     End Sub
     Private Sub cmnMnuGoTo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnMnuGoTo.Click
         Try
-            btnGoToMain.PerformClick()
+            btnGoToMain_Click(sender, e)
         Catch ex As Exception
             Throw ex
         End Try

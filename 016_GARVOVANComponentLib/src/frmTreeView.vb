@@ -322,30 +322,8 @@ Public Class frmTreeView
     End Sub
 
     Private Sub cmnMnuItmGoToMainTable_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmnMnuItmGoToMainTable.Click
-        Dim aFieldInfo() As Reflection.FieldInfo
-        Dim asmblyDll As System.Reflection.Assembly
-        Dim objFormName As Object
-        Dim strAsmblyName As String
-        Dim intIdx As Integer
         Try
-            ' m_strMainForm is a full type name whose first segment names the assembly, so
-            ' "Abc.frmX" loads assembly "Abc".
-            strAsmblyName = Me.m_strMainForm.Split(CChar("."))(0)
-            asmblyDll = System.Reflection.Assembly.Load(strAsmblyName)
-            objFormName = asmblyDll.CreateInstance(m_strMainForm)
-            aFieldInfo = objFormName.GetType.GetFields()
-            For intIdx = 0 To aFieldInfo.Length - 1
-                ' The new form receives its own type name in a public field strFormAssemblyName,
-                ' if it declares one.
-                If aFieldInfo(intIdx).Name = "strFormAssemblyName" Then
-                    aFieldInfo(intIdx).SetValue(objFormName, m_strMainForm)
-                    Exit For
-                End If
-            Next intIdx
-            ' This is late-bound, and m_objParentForm must be an MDI container for MdiParent to be
-            ' accepted.
-            objFormName.MdiParent = Me.m_objParentForm
-            objFormName.Show()
+            ShowMainForm(Me.m_strMainForm, Me.m_objParentForm)
         Catch ex As Exception
             Throw ex
         End Try

@@ -1,0 +1,262 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+
+Public Class DropDownTableButtonTests
+    ''' <summary>The main form that Go To Main opens, named by its full type name.</summary>
+    Public Class frmMainStub
+        Inherits Form
+        Public strFormAssemblyName As String
+    End Class
+
+    Private m_frm As Form
+    Private m_txt As EnhancedTextBox
+    Private m_ddtb As DropDownTableButton
+    Private m_dt As DataTable
+    Private m_lstEvents As List(Of String)
+
+    <SetUp> Public Sub SetUp()
+        m_dt = New DataTable()
+        m_dt.Columns.Add("ID", GetType(String))
+        m_dt.Columns.Add("Description", GetType(String))
+        m_dt.Columns.Add("Price", GetType(Decimal))
+        m_dt.Columns.Add("Created", GetType(DateTime))
+        m_dt.Rows.Add("A1", "Apple", 2.5D, New DateTime(2024, 3, 5))
+        m_dt.Rows.Add("B2", "Banana", 1.25D, New DateTime(2024, 3, 6))
+        m_dt.Rows.Add("A3", "Apricot", 2.5D, New DateTime(2024, 3, 5))
+        m_txt = New EnhancedTextBox With {.Location = New Point(10, 10)}
+        m_ddtb = New DropDownTableButton With {.Location = New Point(120, 10)}
+        m_frm = Ui.Host(m_txt, m_ddtb)
+        m_lstEvents = New List(Of String)
+        m_ddtb.Maximized = False
+        m_ddtb.RelatedControl = m_txt
+        AddHandler m_ddtb.BeforeClick, Sub(s, e)
+                                           m_lstEvents.Add("BeforeClick")
+                                           If s.Type = DropDownTableButton.enumDropDownType.GridView Then s.DataSource = m_dt
+                                       End Sub
+        AddHandler m_ddtb.ClickOnEmpty, Sub(s) m_lstEvents.Add("ClickOnEmpty")
+    End Sub
+
+    <TearDown> Public Sub TearDown()
+        For Each frm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            frm.Close()
+        Next
+    End Sub
+
+    Private ReadOnly Property Popup() As Form
+        Get
+            Return CType(Member(m_ddtb, "m_objfrmDataGrid"), Form)
+        End Get
+    End Property
+
+    Private ReadOnly Property Grid() As MyDataGrid
+        Get
+            Return CType(Member(Popup, "dg"), MyDataGrid)
+        End Get
+    End Property
+
+    Private Function PopupControl(Of T)(ByVal strName As String) As T
+        Return CType(Member(Popup, strName), T)
+    End Function
+
+    Private Sub ClickButton()
+        CType(Member(m_ddtb, "btn"), Button).PerformClick()
+        Ui.Pump()
+    End Sub
+
+    <Test> Public Sub ConstructorSetsTheStatedDefaults()
+        Assert.IsTrue(m_ddtb.ShowImage)
+        Assert.AreEqual(New Size(400, 222), m_ddtb.DataGridSize)
+        Assert.AreEqual("ID,Description", m_ddtb.ColumnName)
+        Assert.AreEqual("100,200", m_ddtb.ColumnSize)
+        Assert.IsTrue(m_ddtb.FullRowSelect)
+        Assert.AreEqual(1, m_ddtb.SearchIndex)
+        Assert.IsTrue(m_ddtb.ShowTextBoxSearch AndAlso m_ddtb.ShowButtonExpandAll AndAlso m_ddtb.ShowButtonCollapseAll)
+        Assert.AreEqual(DropDownTableButton.enumDropDownType.GridView, m_ddtb.Type)
+        Assert.IsTrue(New DropDownTableButton().Maximized)
+    End Sub
+
+    <Test> Public Sub ClickOrF4OpensTheGridUnderTheBoxAndASecondCloses()
+        ClickButton()
+        Assert.AreEqual(New String() {"BeforeClick"}, m_lstEvents.ToArray())
+        Assert.IsTrue(Popup.Visible)
+        Dim ptBox As Point = m_txt.PointToScreen(New Point())
+        Assert.AreEqual(New Point(ptBox.X - 2, ptBox.Y + m_txt.Height - 2), Popup.Location)
+        Dim cols As GridColumnStylesCollection = Grid.TableStyles(0).GridColumnStyles
+        Assert.AreEqual(New String() {"ID", "Description"}, cols.Cast(Of DataGridColumnStyle)().Select(Function(c) c.HeaderText).ToArray())
+        Assert.AreEqual(200, cols(1).Width)
+        ClickButton()
+        Assert.IsFalse(Popup.Visible)
+
+        Ui.Raise(m_txt, "OnKeyDown", New KeyEventArgs(Keys.F4))
+        Assert.IsTrue(Popup.Visible)
+    End Sub
+
+    <Test> Public Sub FiltersByTheChosenColumnAndCountsRecords()
+        m_ddtb.ColumnName = "Code,Name,Price,Date"
+        m_ddtb.ColumnSize = "60,150,80,90"
+        ClickButton()
+        Dim cols As GridColumnStylesCollection = Grid.TableStyles(0).GridColumnStyles
+        Assert.AreEqual("Price|", cols(2).HeaderText)
+        Assert.AreEqual(150, cols(1).Width)
+        Dim cmbFilterBy As ComboBox = PopupControl(Of ComboBox)("cmbFilterBy")
+        Dim txtFilter As TextBox = PopupControl(Of TextBox)("txtFilter")
+        Dim lblRecord As Label = PopupControl(Of Label)("lblRecord")
+        Assert.AreEqual(2, cmbFilterBy.SelectedIndex)
+
+        cmbFilterBy.SelectedIndex = 1
+        txtFilter.Text = "ap"
+        Assert.AreEqual("[Description] LIKE 'ap%'", m_dt.DefaultView.RowFilter)
+        Assert.AreEqual(2, m_dt.DefaultView.Count)
+        StringAssert.StartsWith("2", lblRecord.Text)
+        PopupControl(Of CheckBox)("chkIncrement").Checked = False
+        txtFilter.Text = "an"
+        Assert.AreEqual(1, m_dt.DefaultView.Count)
+
+        cmbFilterBy.SelectedIndex = 2
+        txtFilter.Text = "2.5"
+        Assert.AreEqual("[Price] = 2.5", m_dt.DefaultView.RowFilter)
+        Assert.AreEqual(2, m_dt.DefaultView.Count)
+
+        cmbFilterBy.SelectedIndex = 3
+        PopupControl(Of DateTimePicker)("dtpFilter").Value = New DateTime(2024, 3, 6)
+        PopupControl(Of Button)("btnFilter").PerformClick()
+        Assert.AreEqual(1, m_dt.DefaultView.Count)
+        Assert.AreEqual("B2", m_dt.DefaultView(0)("ID"))
+    End Sub
+
+    <Test> Public Sub TextInTheBoxFiltersOrSelectsItsRow()
+        m_txt.Text = "a*"
+        ClickButton()
+        Assert.AreEqual("[ID] LIKE 'a*'", m_dt.DefaultView.RowFilter)
+        Assert.AreEqual(2, m_dt.DefaultView.Count)
+        ClickButton()
+
+        m_txt.Text = "b2"
+        ClickButton()
+        Assert.AreEqual("", m_dt.DefaultView.RowFilter)
+        Assert.AreEqual(1, Grid.CurrentCell.RowNumber)
+    End Sub
+
+    <Test> Public Sub PickingARowRaisesOnSelectedAndFillsTheBox()
+        Dim bolCancel As Boolean = True
+        Dim lstPicked As New List(Of Object)
+        AddHandler m_ddtb.OnSelected, Sub(s, e)
+                                          lstPicked.Add(e.DataRow("ID"))
+                                          e.Cancel = bolCancel
+                                      End Sub
+        m_ddtb.ReturnColumnIndex = 1
+        ClickButton()
+        Grid.CurrentCell = New DataGridCell(1, 0)
+        Ui.Raise(Grid, "OnKeyDown", New KeyEventArgs(Keys.Space))
+        Assert.AreEqual("", m_txt.Text)
+        Assert.IsFalse(Popup.Visible)
+
+        bolCancel = False
+        ClickButton()
+        Grid.CurrentCell = New DataGridCell(2, 0)
+        GetType(MyDataGrid).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Grid, New Object() {Message.Create(Grid.Handle, 256, IntPtr.Zero, IntPtr.Zero), Keys.Enter})
+        Assert.AreEqual("Apricot", m_txt.Text)
+        Assert.AreEqual(New Object() {"B2", "A3"}, lstPicked.ToArray())
+    End Sub
+
+    <Test> Public Sub EmptyWhenLoadQueriesTheServer()
+        Dim cn As New SqlConnection("Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("GARVOVAN_SQL_PORT") & ";Initial Catalog=DropDown" & Guid.NewGuid().ToString("N").Substring(0, 8) & ";User ID=sa;Password=x")
+        cn.Open()
+        Call New SqlCommand("CREATE TABLE Fruit (ID nvarchar(10), Description nvarchar(50)); INSERT INTO Fruit VALUES ('A1', 'Apple'); INSERT INTO Fruit VALUES ('B2', 'Banana'); INSERT INTO Fruit VALUES ('A3', 'Apricot')", cn).ExecuteNonQuery()
+        m_ddtb.EmptyWhenLoad = True
+        ' The host supplies the command on each ClickOnEmpty, since opening rewrites its text.
+        AddHandler m_ddtb.ClickOnEmpty, Sub(s) s.DataObject = New SqlCommand("SELECT ID, Description FROM Fruit", cn)
+        ClickButton()
+        Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
+        Dim dtLoaded As DataTable = CType(m_ddtb.DataSource, DataTable)
+        Assert.AreEqual(2, dtLoaded.Columns.Count)
+        Assert.AreEqual(0, dtLoaded.Rows.Count)
+
+        Dim txtFilter As TextBox = PopupControl(Of TextBox)("txtFilter")
+        txtFilter.Text = "ap"
+        Ui.Raise(txtFilter, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+        Assert.AreEqual(2, CType(m_ddtb.DataSource, DataTable).Rows.Count)
+        ClickButton()
+
+        m_txt.Text = "B2"
+        ClickButton()
+        Assert.AreEqual(1, CType(m_ddtb.DataSource, DataTable).Rows.Count)
+        StringAssert.EndsWith("WHERE ID = @RelatedValue", m_ddtb.DataObject.CommandText)
+        cn.Close()
+    End Sub
+
+    <Test> Public Sub TreeViewBuildsFindsAndPicksNodes()
+        Dim dtTree As New DataTable()
+        dtTree.Columns.Add("Code", GetType(String))
+        dtTree.Columns.Add("Name", GetType(String))
+        dtTree.Columns.Add("ParentCode", GetType(String))
+        dtTree.Rows.Add("ROOT", "All", "")
+        dtTree.Rows.Add("FRU", "Fruit", "ROOT")
+        dtTree.Rows.Add("APL", "Apple", "FRU")
+        dtTree.Rows.Add("VEG", "Vegetable", "ROOT")
+        dtTree.Rows.Add("APR", "Apricot", "FRU")
+        m_ddtb.Type = DropDownTableButton.enumDropDownType.TreeView
+        m_ddtb.FieldsMappingName = New String() {"Code", "Name", "ParentCode"}
+        m_ddtb.DataSource = dtTree
+        Dim lstPicked As New List(Of String)
+        AddHandler m_ddtb.OnSelectedTree, Sub(s, e) lstPicked.Add(e.Data.strDescription)
+        m_txt.Text = "FRU"
+        ClickButton()
+
+        Dim frmTree As Form = CType(Member(m_ddtb, "m_objfrmTreeView"), Form)
+        Dim trv As TreeView = CType(Member(frmTree, "trvMain"), TreeView)
+        Assert.IsTrue(frmTree.Visible)
+        Assert.AreEqual(1, trv.Nodes.Count)
+        Assert.AreEqual("ROOT - All", trv.Nodes(0).Text)
+        Assert.AreEqual("FRU - Fruit", trv.SelectedNode.Text)
+
+        CType(Member(frmTree, "btnExpandAll"), Button).PerformClick()
+        Assert.IsTrue(trv.Nodes(0).Nodes(0).IsExpanded)
+        CType(Member(frmTree, "btnCollapseAll"), Button).PerformClick()
+        Assert.IsFalse(trv.Nodes(0).IsExpanded)
+
+        CType(Member(frmTree, "txtKeyWord"), TextBox).Text = "ap"
+        Dim btnNext As Button = CType(Member(frmTree, "btnNext"), Button)
+        Dim lstFound As New List(Of String)
+        For i As Integer = 1 To 3
+            btnNext.PerformClick()
+            lstFound.Add(trv.SelectedNode.Text)
+        Next
+        Assert.AreEqual(New String() {"APL - Apple", "APR - Apricot", "APL - Apple"}, lstFound.ToArray())
+
+        Ui.Raise(trv, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.AreEqual("APL", m_txt.Text)
+        Assert.AreEqual(New String() {"Apple"}, lstPicked.ToArray())
+        Assert.IsFalse(frmTree.Visible)
+    End Sub
+
+    <Test> Public Sub TreeViewEmptyWhenLoadRunsTheSchemaOnlyQuery()
+        Dim cn As New SqlConnection("Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("GARVOVAN_SQL_PORT") & ";Initial Catalog=DropDownTree;User ID=sa;Password=x")
+        cn.Open()
+        Call New SqlCommand("CREATE TABLE IF NOT EXISTS Dim (strID nvarchar(10), strDescription nvarchar(50), strDimensionID nvarchar(10))", cn).ExecuteNonQuery()
+        m_ddtb.Type = DropDownTableButton.enumDropDownType.TreeView
+        m_ddtb.EmptyWhenLoad = True
+        m_ddtb.DataObject = New SqlCommand("SELECT strID, strDescription, strDimensionID FROM Dim", cn)
+        ' The empty tree cannot be built: p_GetAllIDInString takes a character off an empty list.
+        Assert.Catch(Of Exception)(Sub() ClickButton())
+        Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
+        Assert.AreEqual(3, CType(m_ddtb.DataSource, DataTable).Columns.Count)
+        Assert.AreEqual("SELECT TOP 0 strID, strDescription, strDimensionID FROM Dim", m_ddtb.DataObject.CommandText)
+        cn.Close()
+    End Sub
+
+    <Test> Public Sub GoToMainOpensTheMainFormInBothPopups()
+        Dim frmParent As New Form With {.IsMdiContainer = True}
+        frmParent.Show()
+        m_ddtb.MainForm = GetType(frmMainStub).FullName
+        m_ddtb.ParentForm = frmParent
+        ClickButton()
+        PopupControl(Of MenuItem)("cmnMnuGoTo").PerformClick()
+        Assert.IsFalse(Popup.Visible)
+        Dim frmTree As Form = CType(Member(m_ddtb, "m_objfrmTreeView"), Form)
+        CType(Member(frmTree, "cmnMnuItmGoToMainTable"), MenuItem).PerformClick()
+        Dim children() As Form = frmParent.MdiChildren
+        Assert.AreEqual(2, children.Length)
+        Assert.IsTrue(children.All(Function(f) TypeOf f Is frmMainStub AndAlso CType(f, frmMainStub).strFormAssemblyName = GetType(frmMainStub).FullName))
+    End Sub
+End Class
