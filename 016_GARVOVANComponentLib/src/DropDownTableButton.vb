@@ -579,6 +579,13 @@ Public Class DropDownTableButton
             Throw New Exception("There is no related control set to this DropDownTableButton.")
         End If
         If Me.m_Type = enumDropDownType.GridView Then
+            ' Inside a data grid the table opens or closes directly, as the tree does below: the
+            ' related control is the cell's text box, and the DataSource was given with the column.
+            If m_bolInDataGrid Then
+                p_SetDataGridBounds()
+                m_objfrmDataGrid.Visible = Not m_objfrmDataGrid.Visible
+                Exit Sub
+            End If
             ' Or evaluates both operands, so both casts always run. The related control must
             ' implement IComponentLib and be a TextBox. The block runs unless editing is disabled
             ' and the box is read-only at the same time.

@@ -1,0 +1,97 @@
+Imports System.Reflection
+
+Public Class InsideGridTests
+    Private m_frm As Form
+
+    <TearDown> Public Sub TearDown()
+        For Each frm As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            frm.Close()
+        Next
+    End Sub
+
+    Private Shared Function Lookup(ByVal ParamArray strNames() As String) As DataTable
+        Dim dt As New DataTable()
+        For Each strName As String In strNames
+            dt.Columns.Add(strName, GetType(String))
+        Next
+        Return dt
+    End Function
+
+    <Test> Public Sub EnhancedDataGridDropDownTableColumnPutsThePickInTheCell()
+        Dim dt As DataTable = Lookup("Code", "Unit")
+        dt.Rows.Add("A", "")
+        dt.Rows.Add("B", "")
+        Dim dtUnits As DataTable = Lookup("ID", "Description")
+        dtUnits.Rows.Add("KG", "Kilogram")
+        dtUnits.Rows.Add("PCS", "Pieces")
+        Dim grid As New EnhancedDataGrid With {.Width = 500, .Height = 200, .AllowDelete = True}
+        m_frm = Ui.Host(grid)
+        grid.DataSource = dt
+        Dim colUnit As DataGridColumnStyle = grid.DataGridColumnStyle("Unit", "Unit", 120, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdDropDownTable, dtDropDownTable:=dtUnits)
+        grid.ApplyColumnStyleSetting(New ArrayList From {grid.DataGridColumnStyle("Code", "Code", 80), colUnit})
+        Dim ddtb As DropDownTableButton = CType(CType(colUnit, DataGridTextBoxColumn).TextBox.Controls(0), DropDownTableButton)
+        grid.CurrentCell = New DataGridCell(1, 1)
+        Ui.Pump()
+
+        CType(Member(ddtb, "btn"), Button).PerformClick()
+        Dim frmPopup As Form = CType(Member(ddtb, "m_objfrmDataGrid"), Form)
+        Assert.IsTrue(frmPopup.Visible)
+        Dim dgPopup As DataGrid = CType(Member(frmPopup, "dg"), DataGrid)
+        dgPopup.CurrentCell = New DataGridCell(1, 0)
+        Ui.Raise(dgPopup, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.IsFalse(frmPopup.Visible)
+        grid.CurrentCell = New DataGridCell(0, 0)
+        Ui.Pump()
+        Assert.AreEqual("PCS", dt.Rows(1)("Unit"))
+    End Sub
+
+    <Test> Public Sub TableStyleDropDownColumnsRaiseOnSelectAndFillTheCell()
+        Dim dt As DataTable = Lookup("Item", "Group")
+        dt.Rows.Add("", "")
+        Dim dv As New DataView(dt)
+        Dim grid As New EnhancedDataGrid2 With {.Width = 500, .Height = 200}
+        m_frm = Ui.Host(grid)
+        grid.DataSource = dv
+        Dim style As New EnhancedDataGridTableStyle With {.MappingName = dt.TableName}
+        style.AddColumnStyle("Item", "Item", 120, colType:=EnhancedDataGridTableStyle.enumType.grdDropDown)
+        style.AddColumnStyle("Group", "Group", 120, colType:=EnhancedDataGridTableStyle.enumType.grdDropDownTree)
+        grid.AddTableStyle(style)
+        Dim colItem As EnhancedDataGridTextColumn = CType(style.GridColumnStyles(0), EnhancedDataGridTextColumn)
+        Dim colGroup As EnhancedDataGridTextColumn = CType(style.GridColumnStyles(1), EnhancedDataGridTextColumn)
+        Dim lstEvents As New List(Of String)
+        AddHandler colItem.BeforeClick, Sub(col)
+                                            Dim dtItems As DataTable = Lookup("ID", "Description")
+                                            dtItems.Rows.Add("BOLT", "Bolt")
+                                            dtItems.Rows.Add("NUT", "Nut")
+                                            col.DataSource = dtItems
+                                        End Sub
+        AddHandler colItem.OnSelect, Sub(col, e) lstEvents.Add("OnSelect " & e.DataRow("ID").ToString())
+        AddHandler colGroup.BeforeClick, Sub(col)
+                                             Dim dtGroups As DataTable = Lookup("strID", "strDescription", "strDimensionID")
+                                             dtGroups.Rows.Add("ALL", "All", "")
+                                             dtGroups.Rows.Add("HW", "Hardware", "ALL")
+                                             col.DataSource = dtGroups
+                                         End Sub
+        AddHandler colGroup.OnSelectTree, Sub(col, e) lstEvents.Add("OnSelectTree " & e.Data.strID)
+
+        grid.CurrentCell = New DataGridCell(0, 1)
+        grid.CurrentCell = New DataGridCell(0, 0)
+        Ui.Pump()
+        CType(colItem.TextBox.Controls(0), MyButton).PerformClick()
+        Dim frmGrid As frmDataGrid = Application.OpenForms.OfType(Of frmDataGrid)().Single()
+        Dim dgPopup As DataGrid = CType(Member(frmGrid, "dg"), DataGrid)
+        dgPopup.CurrentCell = New DataGridCell(1, 0)
+        Ui.Raise(dgPopup, "OnKeyDown", New KeyEventArgs(Keys.Space))
+        Assert.AreEqual("NUT", dv(0)("Item"))
+
+        grid.CurrentCell = New DataGridCell(0, 1)
+        Ui.Pump()
+        CType(colGroup.TextBox.Controls(0), MyButton).PerformClick()
+        Dim frmTree As frmTreeView = Application.OpenForms.OfType(Of frmTreeView)().Single()
+        Dim trv As TreeView = CType(Member(frmTree, "trvMain"), TreeView)
+        trv.SelectedNode = trv.Nodes(0).Nodes(0)
+        Ui.Raise(trv, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Assert.AreEqual("HW", dv(0)("Group"))
+        Assert.AreEqual(New String() {"OnSelect NUT", "OnSelectTree HW"}, lstEvents.ToArray())
+    End Sub
+End Class
