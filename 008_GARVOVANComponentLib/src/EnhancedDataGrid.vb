@@ -413,10 +413,8 @@ Public Class EnhancedDataGrid
     Private Sub EnhancedDataGrid_DataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DataSourceChanged
         Dim dvTransTable As DataView
         If DataSource Is Nothing Then
-            dvTransTable = CType(Me.DataSource, DataTable).DefaultView
+            ' With no source there is no view or position to unhook from, only the grid's own click.
             RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
-            RemoveHandler dvTransTable.ListChanged, AddressOf OnListChanged
-            RemoveHandler Me.Parent.BindingContext.Item(Me.DataSource).PositionChanged, AddressOf p_GridPositionChanged
         Else
             Dim dv1 As DataView = Nothing
             If TypeOf (Me.DataSource) Is DataTable Then
