@@ -49,7 +49,7 @@ Public Class frmMain
         cboUnit.Items.AddRange(New Object() {"Box", "Kilogram", "Piece"})
         Place(New EnhancedCheckBox With {.Text = "Active"}, "Check box")
         Place(New EnhancedDateTimePicker(), "Date")
-        Controls.Add(New EnhancedLabel With {.Type = EnhancedLabel.enumLabelType.FieldValidator, .Text = "* required", .Left = 280, .Top = 70})
+        Controls.Add(New EnhancedLabel With {.Type = EnhancedLabel.enumLabelType.FieldValidator, .Text = "* required", .Left = 280, .Top = 70, .AutoSize = True})
 
         Dim txtProduct = Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.ID}, "Product (grid)")
         Dim ddtbGrid As New DropDownTableButton With {.Left = 280, .Top = txtProduct.Top, .Maximized = False, .ColumnName = "ID,Description,Price", .ColumnSize = "80,150,80"}
@@ -100,7 +100,10 @@ Public Class frmMain
 
         Dim grid As New EnhancedDataGrid With {.Left = 330, .Top = 10, .Width = 640, .Height = 300}
         Controls.Add(grid)
-        grid.DataSource = Products()
+        ' ApplyColumnStyleSetting's table style has no mapping name, so it serves an unnamed table.
+        Dim dtGrid As DataTable = Products()
+        dtGrid.TableName = ""
+        grid.DataSource = dtGrid
         grid.ApplyColumnStyleSetting(New ArrayList From {
             grid.DataGridColumnStyle("ID", "ID", 80),
             grid.DataGridColumnStyle("Description", "Description", 200),
