@@ -29,6 +29,18 @@ Public Class ColumnEditorTests
         Return m_grid.TableStyles(0).GridColumnStyles
     End Function
 
+    ''' <summary>A plain DataGrid beside the EnhancedDataGrid, showing m_dt through the given columns.</summary>
+    Private Function PlainGrid(ByVal ParamArray columns() As DataGridColumnStyle) As DataGrid
+        Dim grid As New DataGrid With {.Width = 400, .Height = 200, .Top = 310}
+        m_frm.Controls.Add(grid)
+        grid.DataSource = m_dt
+        Dim style As New DataGridTableStyle With {.MappingName = m_dt.TableName}
+        style.GridColumnStyles.AddRange(columns)
+        grid.TableStyles.Add(style)
+        Ui.Pump()
+        Return grid
+    End Function
+
     <Test> Public Sub DatePickerEditsDateCellsInBritishForm()
         Dim cols = ApplyStyles(m_grid.DataGridColumnStyle("Code", "Code", 80),
                                m_grid.DataGridColumnStyle("Due", "Due", 120, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdDateTimePicker))
@@ -79,59 +91,36 @@ Public Class ColumnEditorTests
     End Sub
 
     <Test> Public Sub ButtonColumnRaisesClickForItsCellsOnly()
-        Dim grid As New DataGrid With {.Width = 400, .Height = 200}
-        Dim frm As Form = Ui.Host(grid)
-        Try
-            grid.DataSource = m_dt
-            Dim style As New DataGridTableStyle With {.MappingName = m_dt.TableName}
-            style.GridColumnStyles.Add(New DataGridTextBoxColumn With {.MappingName = "Code", .HeaderText = "Code", .Width = 80})
-            Dim colButton As New DataGridButtonColumn.ButtonColumn With {.MappingName = "Unit", .HeaderText = "Unit", .Width = 80, .BackColor = Color.Orange}
-            style.GridColumnStyles.Add(colButton)
-            grid.TableStyles.Add(style)
-            Ui.Pump()
-            Dim lstClicks As New List(Of Point)
-            AddHandler colButton.Click, Sub(s, e) lstClicks.Add(New Point(e.Row, e.Column))
+        Dim colButton As New DataGridButtonColumn.ButtonColumn With {.MappingName = "Unit", .HeaderText = "Unit", .Width = 80, .BackColor = Color.Orange}
+        Dim grid As DataGrid = PlainGrid(New DataGridTextBoxColumn With {.MappingName = "Code", .HeaderText = "Code", .Width = 80}, colButton)
+        Dim lstClicks As New List(Of Point)
+        AddHandler colButton.Click, Sub(s, e) lstClicks.Add(New Point(e.Row, e.Column))
 
-            For Each cell As Point In {New Point(2, 1), New Point(1, 0)}
-                Dim rect As Rectangle = grid.GetCellBounds(cell.X, cell.Y)
-                Dim args As New MouseEventArgs(MouseButtons.Left, 1, rect.X + 5, rect.Y + 5, 0)
-                Ui.Raise(grid, "OnMouseDown", args)
-                Ui.Raise(grid, "OnMouseUp", args)
-            Next
-            Dim rectHeader As Rectangle = grid.GetCellBounds(0, 1)
-            Dim argsHeader As New MouseEventArgs(MouseButtons.Left, 1, rectHeader.X + 5, rectHeader.Y - 5, 0)
-            Ui.Raise(grid, "OnMouseUp", argsHeader)
-            Assert.AreEqual(New Point() {New Point(2, 1)}, lstClicks.ToArray())
+        For Each cell As Point In {New Point(2, 1), New Point(1, 0)}
+            Dim rect As Rectangle = grid.GetCellBounds(cell.X, cell.Y)
+            Dim args As New MouseEventArgs(MouseButtons.Left, 1, rect.X + 5, rect.Y + 5, 0)
+            Ui.Raise(grid, "OnMouseDown", args)
+            Ui.Raise(grid, "OnMouseUp", args)
+        Next
+        Dim rectHeader As Rectangle = grid.GetCellBounds(0, 1)
+        Ui.Raise(grid, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, rectHeader.X + 5, rectHeader.Y - 5, 0))
+        Assert.AreEqual(New Point() {New Point(2, 1)}, lstClicks.ToArray())
 
-            Dim rectCell As Rectangle = grid.GetCellBounds(0, 1)
-            Using bmp As New Bitmap(grid.Width, grid.Height)
-                grid.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
-                Assert.AreEqual(Color.Orange.ToArgb(), bmp.GetPixel(rectCell.X + 3, rectCell.Bottom - 4).ToArgb())
-            End Using
-        Finally
-            frm.Close()
-        End Try
+        Using bmp As New Bitmap(grid.Width, grid.Height)
+            grid.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
+            Assert.AreEqual(Color.Orange.ToArgb(), bmp.GetPixel(rectHeader.X + 3, rectHeader.Bottom - 4).ToArgb())
+        End Using
     End Sub
 
     <Test> Public Sub ColoredColumnPaintsTextAfterFRed()
-        Dim grid As New DataGrid With {.Width = 400, .Height = 200}
-        Dim frm As Form = Ui.Host(grid)
-        Try
-            grid.DataSource = m_dt
-            Dim style As New DataGridTableStyle With {.MappingName = m_dt.TableName}
-            style.GridColumnStyles.Add(New DataGridColoredTextBoxColumn With {.MappingName = "Code", .HeaderText = "Code", .Width = 120})
-            grid.TableStyles.Add(style)
-            Ui.Pump()
-            Using bmp As New Bitmap(grid.Width, grid.Height)
-                grid.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
-                Dim colorRow = Function(intRow As Integer) bmp.GetPixel(grid.GetCellBounds(intRow, 0).Right - 4, grid.GetCellBounds(intRow, 0).Bottom - 4)
-                Assert.Greater(CInt(colorRow(1).R) - CInt(colorRow(1).G), 40)
-                Assert.Less(Math.Abs(CInt(colorRow(0).R) - CInt(colorRow(0).G)), 10)
-                Assert.Less(Math.Abs(CInt(colorRow(2).R) - CInt(colorRow(2).G)), 10)
-            End Using
-        Finally
-            frm.Close()
-        End Try
+        Dim grid As DataGrid = PlainGrid(New DataGridColoredTextBoxColumn With {.MappingName = "Code", .HeaderText = "Code", .Width = 120})
+        Using bmp As New Bitmap(grid.Width, grid.Height)
+            grid.DrawToBitmap(bmp, New Rectangle(0, 0, bmp.Width, bmp.Height))
+            Dim colorRow = Function(intRow As Integer) bmp.GetPixel(grid.GetCellBounds(intRow, 0).Right - 4, grid.GetCellBounds(intRow, 0).Bottom - 4)
+            Assert.Greater(CInt(colorRow(1).R) - CInt(colorRow(1).G), 40)
+            Assert.Less(Math.Abs(CInt(colorRow(0).R) - CInt(colorRow(0).G)), 10)
+            Assert.Less(Math.Abs(CInt(colorRow(2).R) - CInt(colorRow(2).G)), 10)
+        End Using
     End Sub
 
     <Test> Public Sub MyDataGridRaisesEnterPressed()

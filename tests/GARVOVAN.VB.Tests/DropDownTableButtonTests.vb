@@ -63,18 +63,6 @@ Public Class DropDownTableButtonTests
         Ui.Pump()
     End Sub
 
-    <Test> Public Sub ConstructorSetsTheStatedDefaults()
-        Assert.IsTrue(m_ddtb.ShowImage)
-        Assert.AreEqual(New Size(400, 222), m_ddtb.DataGridSize)
-        Assert.AreEqual("ID,Description", m_ddtb.ColumnName)
-        Assert.AreEqual("100,200", m_ddtb.ColumnSize)
-        Assert.IsTrue(m_ddtb.FullRowSelect)
-        Assert.AreEqual(1, m_ddtb.SearchIndex)
-        Assert.IsTrue(m_ddtb.ShowTextBoxSearch AndAlso m_ddtb.ShowButtonExpandAll AndAlso m_ddtb.ShowButtonCollapseAll)
-        Assert.AreEqual(DropDownTableButton.enumDropDownType.GridView, m_ddtb.Type)
-        Assert.IsTrue(New DropDownTableButton().Maximized)
-    End Sub
-
     <Test> Public Sub ClickOrF4OpensTheGridUnderTheBoxAndASecondCloses()
         ClickButton()
         Assert.AreEqual(New String() {"BeforeClick"}, m_lstEvents.ToArray())

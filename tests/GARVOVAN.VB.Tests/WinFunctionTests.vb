@@ -44,14 +44,8 @@ Public Class WinFunctionTests
         Assert.AreEqual(New DateTime(1900, 1, 1), rowNull.Created)
     End Sub
 
-    <Test> Public Sub FillsFieldsFromSqlCeReaderByPosition()
-        Dim strFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sdf")
-        Dim cn As New SqlCeConnection("Data Source=" & strFile)
-        cn.Open()
-        For Each strSql As String In (CREATE_TABLE & "; " & INSERT_ROWS).Split(";"c)
-            Call New SqlCeCommand(strSql, cn).ExecuteNonQuery()
-        Next
-        Dim rd As SqlCeDataReader = New SqlCeCommand("SELECT * FROM Item", cn).ExecuteReader()
+    ''' <summary>Copies the full row and the NULL row through the overload for the reader's type, then checks them.</summary>
+    Private Shared Sub ReadRows(ByVal rd As Object)
         Dim rowFull As New Row, rowNull As New Row
         Dim fn As New WinFunction
         rd.Read()
@@ -59,8 +53,18 @@ Public Class WinFunctionTests
         rd.Read()
         fn.p_SetDataFromSqlCeReader(rowNull, rd)
         rd.Close()
-        cn.Close()
         AssertRows(rowFull, rowNull)
+    End Sub
+
+    <Test> Public Sub FillsFieldsFromSqlCeReaderByPosition()
+        Dim strFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sdf")
+        Dim cn As New SqlCeConnection("Data Source=" & strFile)
+        cn.Open()
+        For Each strSql As String In (CREATE_TABLE & "; " & INSERT_ROWS).Split(";"c)
+            Call New SqlCeCommand(strSql, cn).ExecuteNonQuery()
+        Next
+        ReadRows(New SqlCeCommand("SELECT * FROM Item", cn).ExecuteReader())
+        cn.Close()
     End Sub
 
     <Test> Public Sub FillsFieldsFromSqlClientReaderByPosition()
@@ -68,15 +72,7 @@ Public Class WinFunctionTests
         Using cn As New SqlConnection("Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("GARVOVAN_SQL_PORT") & ";Initial Catalog=" & strCatalog & ";User ID=sa;Password=x")
             cn.Open()
             Call New SqlCommand(CREATE_TABLE & "; " & INSERT_ROWS, cn).ExecuteNonQuery()
-            Dim rd As SqlDataReader = New SqlCommand("SELECT * FROM Item", cn).ExecuteReader()
-            Dim rowFull As New Row, rowNull As New Row
-            Dim fn As New WinFunction
-            rd.Read()
-            fn.p_SetDataFromSqlCeReader(rowFull, rd)
-            rd.Read()
-            fn.p_SetDataFromSqlCeReader(rowNull, rd)
-            rd.Close()
-            AssertRows(rowFull, rowNull)
+            ReadRows(New SqlCommand("SELECT * FROM Item", cn).ExecuteReader())
         End Using
     End Sub
 
