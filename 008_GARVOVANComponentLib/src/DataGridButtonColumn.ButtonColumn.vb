@@ -14,13 +14,13 @@ Partial Public Class DataGridButtonColumn
         End Sub
 
         Protected Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal backBrush As Brush, ByVal foreBrush As Brush, ByVal alignToRight As Boolean)
-            p_JoinGrid()
+            p_SetColumnIndex()
             Dim bolPressed As Boolean = tmrRedraw.Enabled AndAlso ptRedraw.X = rowNum AndAlso ptRedraw.Y = intColor
             p_PaintButton(g, bounds, p_CellText(source, rowNum), bolPressed)
         End Sub
 
         Private Sub dg_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles dg.MouseDown
-            p_JoinGrid()
+            p_SetColumnIndex()
             Dim ht As DataGrid.HitTestInfo = dg.HitTest(New Point(e.X, e.Y))
             If ht.Column = intColor And ht.Type = DataGrid.HitTestType.Cell Then
                 rectPaint = dg.GetCellBounds(ht.Row, ht.Column)
@@ -33,10 +33,9 @@ Partial Public Class DataGridButtonColumn
             End If
         End Sub
 
-        ''' <summary>Joins the grid the column is added to; intColor is the column's index.</summary>
-        Private Sub p_JoinGrid()
+        ''' <summary>intColor is the column's index in its table style, as the grid's hit tests count it.</summary>
+        Private Sub p_SetColumnIndex()
             If Me.DataGridTableStyle Is Nothing Then Return
-            If dg Is Nothing Then dg = Me.DataGridTableStyle.DataGrid
             intColor = Me.DataGridTableStyle.GridColumnStyles.IndexOf(Me)
         End Sub
 

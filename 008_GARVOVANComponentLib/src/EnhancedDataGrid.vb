@@ -411,7 +411,6 @@ Public Class EnhancedDataGrid
 
 
     Private Sub EnhancedDataGrid_DataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DataSourceChanged
-        Dim dvTransTable As DataView
         If DataSource Is Nothing Then
             ' With no source there is no view or position to unhook from, only the grid's own click.
             RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
