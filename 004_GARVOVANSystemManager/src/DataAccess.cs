@@ -202,7 +202,7 @@ namespace GARVOVAN.SystemManager
 
 		public SqlCommand GetCommandTable()
 		{
-			return p_GetCommand(CommandType.TableDirect, null);
+			return p_GetCommand(CommandType.Text, null);
 		}
 
 		public SqlCommand GetCommandSP(string strCommandText)
@@ -217,7 +217,7 @@ namespace GARVOVAN.SystemManager
 
 		public SqlCommand GetCommandTable(string strCommandText)
 		{
-			return p_GetCommand(CommandType.TableDirect, strCommandText);
+			return p_GetCommand(CommandType.Text, "SELECT * FROM " + strCommandText);
 		}
 
 		/// <summary>
@@ -396,7 +396,7 @@ namespace GARVOVAN.SystemManager
 			}
 			if (m_intTransactionLevel == 0 && p_intServerTransactionCount() > 0)
 			{
-				m_sqlTransaction.Rollback();
+				p_GetCommand(CommandType.Text, "ROLLBACK TRANSACTION").ExecuteNonQuery();
 				m_intTransactionLevel = 0;
 				m_sqlTransaction = null;
 				throw new Exception("Unbalanced transactions between server and client.");

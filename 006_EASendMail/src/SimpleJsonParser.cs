@@ -82,7 +82,7 @@ namespace EASendMail
                         {
                             if (item[item.Length - 1] == ',')
                             {
-                                item = item.Substring(0, item.Length - 1);
+                                item = item.Substring(0, item.Length - 1).Trim("\r\n\t ".ToCharArray());
                             }
                             items.Add(item);
                         }
@@ -96,7 +96,7 @@ namespace EASendMail
             {
                 if (last[last.Length - 1] == ',')
                 {
-                    last = last.Substring(0, last.Length - 1);
+                    last = last.Substring(0, last.Length - 1).Trim("\r\n\t ".ToCharArray());
                 }
                 items.Add(last);
             }

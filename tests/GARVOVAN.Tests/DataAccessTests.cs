@@ -93,6 +93,19 @@ namespace GARVOVAN.Tests
 		}
 
 		[Test]
+		public void BeginRollsBackAServerTransactionTheClientDidNotStart()
+		{
+			m_da.GetCommandText("BEGIN TRANSACTION").ExecuteNonQuery();
+			Exception ex = Assert.Throws<Exception>(() => m_da.BeginTransaction());
+			Assert.That(ex.Message, Is.EqualTo("Unbalanced transactions between server and client."));
+			Assert.That(m_da.GetCommandText("SELECT @@TRANCOUNT").ExecuteScalar(), Is.EqualTo(0));
+			m_da.BeginTransaction();
+			m_da.GetCommandText("INSERT INTO " + m_strTable + " (ID, Name) VALUES (1, 'a')").ExecuteNonQuery();
+			m_da.Commit();
+			Assert.That(CountFromOtherConnection(), Is.EqualTo(1));
+		}
+
+		[Test]
 		public void CommandBuildersBindConnectionAndTransaction()
 		{
 			m_da.CloseConnection();
@@ -102,17 +115,19 @@ namespace GARVOVAN.Tests
 			Assert.That(Assert.Throws<SqlException>(() => cmdSP.ExecuteNonQuery()).Number, Is.EqualTo(2812));
 
 			m_da.BeginTransaction();
-			// SqlClient itself refuses CommandType.TableDirect.
-			Assert.Throws<ArgumentOutOfRangeException>(() => m_da.GetCommandTable());
-			Assert.Throws<ArgumentOutOfRangeException>(() => m_da.GetCommandTable(m_strTable));
-			foreach (SqlCommand cmd in new[] { m_da.GetCommandText(), m_da.GetCommandSP() })
+			m_da.GetCommandText("INSERT INTO " + m_strTable + " (ID, Name) VALUES (1, 'a'), (2, 'b')").ExecuteNonQuery();
+			DataTable dt = new DataTable();
+			new SqlDataAdapter(m_da.GetCommandTable(m_strTable)).Fill(dt);
+			Assert.That(dt.Rows.Count, Is.EqualTo(2));
+			Assert.That(dt.Rows[1]["Name"], Is.EqualTo("b"));
+			foreach (SqlCommand cmd in new[] { m_da.GetCommandText(), m_da.GetCommandSP(), m_da.GetCommandTable() })
 			{
 				Assert.That(cmd.Connection, Is.SameAs(m_da.GetConnection()));
 				Assert.That(cmd.Transaction, Is.SameAs(m_da.GetTransaction()));
 				Assert.That(cmd.CommandTimeout, Is.EqualTo(300));
 			}
 			SqlCommand cmdText = m_da.GetCommandText("SELECT COUNT(*) FROM " + m_strTable);
-			Assert.That(cmdText.ExecuteScalar(), Is.EqualTo(0));
+			Assert.That(cmdText.ExecuteScalar(), Is.EqualTo(2));
 			m_da.Commit();
 		}
 

@@ -10,6 +10,7 @@ namespace GARVOVAN.Tests
 		{
 			string[] items = SimpleJsonParser.ParseArray(" [\"a,b\", 12, {\"x\": [1, 2]}, [3, \"]\"], \"q\\\"x\"]\r\n");
 			Assert.That(items, Is.EqualTo(new[] { "\"a,b\"", "12", "{\"x\": [1, 2]}", "[3, \"]\"]", "\"q\\\"x\"" }));
+			Assert.That(SimpleJsonParser.ParseArray("[1 , \"b\" ,true ]"), Is.EqualTo(new[] { "1", "\"b\"", "true" }));
 			Assert.That(SimpleJsonParser.ParseArray("[]"), Is.Empty);
 			Assert.That(SimpleJsonParser.ParseArray("  "), Is.Empty);
 		}
