@@ -248,10 +248,10 @@ namespace GARVOVAN.ComponentLib
 				this.btnSaveExceptionReport.Visible = false;
 
 				// Size, MinimumSize and MaximumSize are kept equal so the dialog stays pinned at
-				// the collapsed or expanded height.
-				this.Size = new Size(482, 120);
-				this.MinimumSize = new Size(482, 120);
-				this.MaximumSize = new Size(482, 120);
+				// the collapsed or expanded height; the width stays as the form has scaled it.
+				this.Size = new Size(this.Width, 120);
+				this.MinimumSize = new Size(this.Width, 120);
+				this.MaximumSize = new Size(this.Width, 120);
 			}
 			else
 			{
@@ -259,9 +259,9 @@ namespace GARVOVAN.ComponentLib
 				this.m_bolDetailClicked = true;
 				this.btnSaveExceptionReport.Visible = true;
 
-				this.Size = new Size(482, 336);
-				this.MinimumSize = new Size(482, 336);
-				this.MaximumSize = new Size(482, 336);
+				this.Size = new Size(this.Width, 336);
+				this.MinimumSize = new Size(this.Width, 336);
+				this.MaximumSize = new Size(this.Width, 336);
 			}
 		}
 

@@ -31,8 +31,6 @@ namespace GARVOVAN.ComponentLib
         {
             this.MouseEnter += new EventHandler(EnhancedMaskedTextBox_MouseEnter);
             this.MouseLeave += new EventHandler(EnhancedMaskedTextBox_MouseLeave);
-            this.KeyPress += new KeyPressEventHandler(EnhancedTextBox_KeyPress);
-            this.KeyDown += new KeyEventHandler(EnhancedTextBox_KeyDown);
             this.GotFocus += new EventHandler(EnhancedMaskedTextBox_GotFocus);
             this.Click += new EventHandler(EnhancedMaskedTextBox_Click);
 
@@ -194,7 +192,7 @@ namespace GARVOVAN.ComponentLib
             }
         }
 
-        private void EnhancedTextBox_KeyPress(object sender, KeyPressEventArgs e)
+        protected override void OnKeyPress(KeyPressEventArgs e)
         {
             try
             {
@@ -212,6 +210,8 @@ namespace GARVOVAN.ComponentLib
                     e.Handled = true;
                     SendKeys.Send("{TAB}");
                 }
+                if (!e.Handled)
+                    base.OnKeyPress(e);
             }
             catch (Exception ex)
             {
@@ -220,7 +220,7 @@ namespace GARVOVAN.ComponentLib
             }
         }
 
-        private void EnhancedTextBox_KeyDown(object sender, KeyEventArgs e)
+        protected override void OnKeyDown(KeyEventArgs e)
         {
             try
             {
@@ -233,6 +233,8 @@ namespace GARVOVAN.ComponentLib
                 // not catch it and it has to be handled here.
                 if (m_DisableEdit && e.KeyCode == Keys.Delete)
                     e.Handled = true;
+                else
+                    base.OnKeyDown(e);
             }
             catch (Exception ex)
             {

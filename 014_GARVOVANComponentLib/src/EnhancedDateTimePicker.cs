@@ -93,7 +93,8 @@ namespace GARVOVAN.ComponentLib
         }
         /// <summary>
         /// Enter becomes a Tab so the form moves to the next field; the key still goes on to
-        /// base.OnKeyDown. When EnterForTab is false, Enter is passed on unchanged.
+        /// base.OnKeyDown. When EnterForTab is false, Enter is passed on unchanged. Any other key
+        /// reaches base.OnKeyDown only while editing is allowed.
         /// </summary>
         protected override void OnKeyDown(KeyEventArgs e)
         {
@@ -108,7 +109,8 @@ namespace GARVOVAN.ComponentLib
                     // IF DISABLE EDIT = TRUE THEN THE KEY IS MARKED AS HANDLED
                     e.Handled = m_DisableEdit;
                 }
-                base.OnKeyDown(e);
+                if (!e.Handled)
+                    base.OnKeyDown(e);
             }
             catch (Exception ex) {
                 // Records the error for Err in the Visual Basic runtime, then throws it again so

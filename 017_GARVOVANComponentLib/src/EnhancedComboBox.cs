@@ -256,7 +256,8 @@ namespace GARVOVAN.ComponentLib
         #region Event Handler
         /// <summary>
         /// Focus is held here when the text is not empty and matches no entry. When empty strings
-        /// are not accepted, blank or whitespace-only text also holds focus.
+        /// are not accepted, blank or whitespace-only text also holds focus. Leave comes before the
+        /// focus has moved, so the focus is taken back once it has.
         /// </summary>
         private void EnhancedComboBox_Leave(object sender, EventArgs e)
         {
@@ -267,13 +268,13 @@ namespace GARVOVAN.ComponentLib
                     if (Operators.CompareString(Text.Trim(), string.Empty, false) != 0)
                     {
                         if (FindString(Text) == -1)
-                            Focus();
+                            BeginInvoke(new Func<bool>(Focus));
                     }
                 }
                 else if (Operators.CompareString(Text.Trim(), string.Empty, false) == 0)
-                    Focus();
+                    BeginInvoke(new Func<bool>(Focus));
                 else if (FindString(Text) == -1)
-                    Focus();
+                    BeginInvoke(new Func<bool>(Focus));
             }
             catch (Exception ex)
             {

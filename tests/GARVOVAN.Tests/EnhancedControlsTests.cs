@@ -19,7 +19,7 @@ namespace GARVOVAN.Tests
 		[Test]
 		public void MaskedTextBoxMovesOnSelectsAllAndDisablesEdit()
 		{
-			EnhancedMaskedTextBox txt = new EnhancedMaskedTextBox { Text = "ABC-123", ToolTipText = " hint " };
+			EnhancedMaskedTextBox txt = new EnhancedMaskedTextBox { Mask = "LLL-000", Text = "ABC123", ToolTipText = " hint " };
 			TextBox txtNext = new TextBox();
 			m_frm = Ui.Host(txt, txtNext);
 			Assert.That(txt.ToolTipText, Is.EqualTo("hint"));
@@ -31,8 +31,11 @@ namespace GARVOVAN.Tests
 
 			IComponentLib lib = txt;
 			lib.DisableEdit = true;
-			Assert.That(Ui.Raise(txt, "OnKeyPress", new KeyPressEventArgs('a')).Handled, Is.True);
-			Assert.That(Ui.Raise(txt, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.True);
+			txt.Select(0, 0);
+			Ui.Type("Z");
+			txt.Select(txt.TextLength, 0);
+			Ui.Type("{BACKSPACE}");
+			Assert.That(txt.Text, Is.EqualTo("ABC-123"));
 			txt.ReadOnly = true;
 			lib.DisableEdit = true;
 			Assert.That(txt.get_DisableEdit(), Is.False);
@@ -77,15 +80,14 @@ namespace GARVOVAN.Tests
 			TextBox txtNext = new TextBox();
 			m_frm = Ui.Host(cbo, txtNext);
 
-			// Leave is raised once the focus is already on the next box, where Focus can take it back.
-			cbo.Text = "Cherry";
-			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Ui.InLoop(() => cbo.Focus(), () => { });
+			Ui.Type("zz", "{TAB}");
 			Assert.That(m_frm.ActiveControl, Is.SameAs(cbo));
-			cbo.Text = "";
-			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Ui.Type("{BACKSPACE}{BACKSPACE}", "{TAB}");
 			Assert.That(m_frm.ActiveControl, Is.SameAs(txtNext));
 			cbo.EmptyStringEnable = false;
-			Ui.InLoop(() => txtNext.Focus(), () => Ui.Raise(cbo, "OnLeave", EventArgs.Empty), () => { });
+			Ui.InLoop(() => cbo.Focus(), () => { });
+			Ui.Type("{TAB}");
 			Assert.That(m_frm.ActiveControl, Is.SameAs(cbo));
 		}
 
@@ -135,6 +137,8 @@ namespace GARVOVAN.Tests
 			Ui.InLoop(() => dtp.Focus(), () => { });
 			dtp.Value = new DateTime(2025, 1, 1);
 			Ui.Raise(dtp, "OnCloseUp", EventArgs.Empty);
+			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2024, 3, 5)));
+			Ui.Type("{RIGHT}", "{UP}", "{UP}");
 			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2024, 3, 5)));
 
 			dtp.DisableEdit = false;

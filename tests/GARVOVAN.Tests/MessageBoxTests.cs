@@ -72,21 +72,24 @@ namespace GARVOVAN.Tests
 			Assert.That(((Label)Ui.Field(new frmExceptionHandlerMsgBox(new ApplicationException("boom")), "lblExceptionMessage")).Text, Is.EqualTo("boom"));
 
 			frm.Show();
-			PictureBox picDetail = (PictureBox)Ui.Field(frm, "picDetail");
-			Button btnSave = (Button)Ui.Field(frm, "btnSaveExceptionReport");
-			Ui.Raise(picDetail, "OnClick", EventArgs.Empty);
-			Assert.That(frm.Size, Is.EqualTo(new Size(482, 336)));
+			Ui.Activate(frm);
+			Control picDetail = frm.Controls["picDetail"];
+			Control btnSave = frm.Controls["btnSaveExceptionReport"];
+			int intWidth = frm.Width;
+			Ui.Click(picDetail);
+			Assert.That(frm.Size, Is.EqualTo(new Size(intWidth, 336)));
 			Assert.That(btnSave.Visible, Is.True);
+			Assert.That(frm.ClientRectangle.Contains(btnSave.Bounds), Is.True);
 
 			string strSaid = null;
-			Ui.AnswerModal(() => Ui.Raise(btnSave, "OnClick", EventArgs.Empty), box => strSaid = (string)Ui.Field(box, "msgbox_text"), DialogResult.OK);
+			Ui.AnswerModal(() => Ui.Click(btnSave), box => strSaid = (string)Ui.Field(box, "msgbox_text"), DialogResult.OK);
 			string strLog = strLogFolder + DateTime.Now.ToString("yyMMdd") + ".log";
 			StringAssert.StartsWith("Log file has been saved into " + strLog, strSaid);
 			StringAssert.Contains(exDuplicate.ToString(), File.ReadAllText(strLog));
 			Assert.That(frm.DialogResult, Is.EqualTo(DialogResult.OK));
 
-			Ui.Raise(picDetail, "OnClick", EventArgs.Empty);
-			Assert.That(frm.Size, Is.EqualTo(new Size(482, 120)));
+			Ui.Click(picDetail);
+			Assert.That(frm.Size, Is.EqualTo(new Size(intWidth, 120)));
 			frm.Close();
 		}
 	}

@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
@@ -27,6 +28,8 @@ namespace GARVOVAN.Tests
 		[DllImport("libX11")] static extern IntPtr XInternAtom(IntPtr display, string name, bool onlyIfExists);
 		[DllImport("libX11")] static extern int XChangeProperty(IntPtr display, IntPtr window, IntPtr property, IntPtr type, int format, int mode, ref IntPtr data, int count);
 		[DllImport("libX11")] static extern int XFlush(IntPtr display);
+		[DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, IntPtr delay);
+		[DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, int button, bool isPress, IntPtr delay);
 		static IntPtr s_display;
 
 		/// <summary>
@@ -46,6 +49,27 @@ namespace GARVOVAN.Tests
 		{
 			for (int i = 0; i < 5; i++)
 				Application.DoEvents();
+		}
+
+		/// <summary>
+		/// Types keys (SendKeys syntax) into the focused control of the active form, inside a real
+		/// message loop; each string is sent once the one before has been handled, since Mono
+		/// hands typed characters on after the keys that follow them.
+		/// </summary>
+		public static void Type(params string[] keys)
+		{
+			InLoop(keys.Select(k => (Action)(() => SendKeys.Send(k))).Concat(new Action[] { () => { }, () => { } }).ToArray());
+		}
+
+		/// <summary>Clicks a control's middle with the left button through the X server, as the mouse does.</summary>
+		public static void Click(Control ctl)
+		{
+			Point pt = ctl.PointToScreen(new Point(ctl.Width / 2, ctl.Height / 2));
+			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
+			XTestFakeButtonEvent(s_display, 1, true, IntPtr.Zero);
+			XTestFakeButtonEvent(s_display, 1, false, IntPtr.Zero);
+			XFlush(s_display);
+			for (int i = 0; i < 10; i++) { System.Threading.Thread.Sleep(20); Application.DoEvents(); }
 		}
 
 		public static T Raise<T>(Control ctl, string strMethod, T e) where T : EventArgs
@@ -91,9 +115,7 @@ namespace GARVOVAN.Tests
 		/// <summary>Presses Enter in a control and says which control has the focus after.</summary>
 		public static Control PressEnter(Control ctl)
 		{
-			InLoop(() => ctl.Focus(),
-				() => { Raise(ctl, "OnKeyDown", new KeyEventArgs(Keys.Return)); Raise(ctl, "OnKeyPress", new KeyPressEventArgs('\r')); },
-				() => { });
+			InLoop(() => ctl.Focus(), () => SendKeys.Send("{ENTER}"), () => { }, () => { });
 			return ctl.FindForm().ActiveControl;
 		}
 
