@@ -14,7 +14,7 @@ if [ -f stubs/SqlServer/SqlServer.csproj ]; then
   for i in $(seq 50); do (echo > /dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.2; done
 fi
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe"
-MONO_IOMAP=all xvfb-run -a mono "$runner" tests/*/bin/Release/net48/*Tests.dll --noheader --result="$work/TestResult.xml"
+MONO_IOMAP=all xvfb-run -a mono "$runner" tests/*/bin/Release/net48/*Tests.dll --agents=1 --noheader --result="$work/TestResult.xml"
 rc=$?
 python3 - "$work/TestResult.xml" "$rc" <<'PY'
 import sys, xml.etree.ElementTree as ET

@@ -823,6 +823,8 @@ Public Class EnhancedDataGrid
             ' For a DataView source, column types are read from the underlying table.
             datSource = CType(Me.DataSource, DataView).Table
         End If
+        ' The style applies to the grid only while MappingName equals the bound table's name.
+        dtgTableStyle.MappingName = datSource.TableName
 
         ' Loop thrue TableStyle (Column Style) and set the column type
         For index As Integer = 0 To GridColumns.Count - 1

@@ -452,7 +452,7 @@ Public Class EnhancedDataGridTextColumn
 
     Public ColumnSize As String
     Public ColumnName As String
-    Public DataGridSize As Size
+    Public DataGridSize As Size = New Size(400, 222)
     Public SearchIndex As Integer
     Public ReturnColumnIndex As Integer
     Friend isNumCol As Boolean

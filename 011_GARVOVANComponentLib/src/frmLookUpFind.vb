@@ -63,6 +63,8 @@ Public Class frmLookUpFind
             ' Set before copying and cleared in Catch, so the flag stays true only when every copy
             ' succeeded and the form closed.
             p_isRowSelected = True
+            ' An empty view has no row to copy: it fails as reading a missing row does.
+            If P_dTableLookUp.DefaultView.Count = 0 Then Throw New IndexOutOfRangeException()
             For intCount = 0 To P_objControl.Length - 1
                 If Not IsNothing(P_objControl(intCount)) Then
                     ' Control i receives column i of the current row, so array positions must

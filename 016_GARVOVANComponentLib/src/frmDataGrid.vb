@@ -117,6 +117,7 @@ Public Class frmDataGrid
         ts = New DataGridTableStyle
 
         dtb = CType(dg.DataSource, DataTable)
+        ts.MappingName = dtb.TableName
         ' Columns pair up by position: name i labels DataTable column i and takes width i. The
         ' table needs at least as many columns, and the size list at least as many entries, as
         ' there are names.
@@ -756,13 +757,16 @@ Public Class frmDataGrid
                 End If
             End If
         ElseIf dt.Columns(strColumnSelectedValue).DataType Is GetType(System.Decimal) Then
-            ' Empty number input becomes 0, written back into the box, which raises TextChanged.
-            If txtFilter.Text.Trim = String.Empty Then
+            ' An empty number box filters nothing in memory. Against the database it becomes 0,
+            ' written back into the box, which raises TextChanged.
+            If txtFilter.Text.Trim = String.Empty And m_EmptyWhenLoad Then
                 txtFilter.Text = "0"
             End If
             ' Val reads only the leading number, so "12.5kg" gives 12.5; invariant formatting
             ' keeps "." as the decimal point in the filter.
-            strFilter = strColName + " = " + Val(txtFilter.Text.Trim).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            If Not txtFilter.Text.Trim = String.Empty Then
+                strFilter = strColName + " = " + Val(txtFilter.Text.Trim).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            End If
         End If
 
         p_GenerateFilter = strFilter

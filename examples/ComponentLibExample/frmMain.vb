@@ -80,7 +80,7 @@ Public Class frmMain
         AddHandler btnLookUp.BeforeClick, Sub()
                                               btnLookUp.dTableLookUp = Products()
                                               btnLookUp.objControl = New Control() {txtLookCode, txtLookName}
-                                              btnLookUp.FormSize = New Size(420, 300)
+                                              btnLookUp.FormSize = New Size(720, 530)
                                           End Sub
 
         Dim txtServer = Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.ID}, "Product (server)")
@@ -100,10 +100,7 @@ Public Class frmMain
 
         Dim grid As New EnhancedDataGrid With {.Left = 330, .Top = 10, .Width = 640, .Height = 300}
         Controls.Add(grid)
-        ' ApplyColumnStyleSetting's table style has no mapping name, so it serves an unnamed table.
-        Dim dtGrid As DataTable = Products()
-        dtGrid.TableName = ""
-        grid.DataSource = dtGrid
+        grid.DataSource = Products()
         grid.ApplyColumnStyleSetting(New ArrayList From {
             grid.DataGridColumnStyle("ID", "ID", 80),
             grid.DataGridColumnStyle("Description", "Description", 200),

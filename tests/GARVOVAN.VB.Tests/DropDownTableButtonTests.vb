@@ -15,7 +15,7 @@ Public Class DropDownTableButtonTests
     Private m_lstEvents As List(Of String)
 
     <SetUp> Public Sub SetUp()
-        m_dt = New DataTable()
+        m_dt = New DataTable("Items")
         m_dt.Columns.Add("ID", GetType(String))
         m_dt.Columns.Add("Description", GetType(String))
         m_dt.Columns.Add("Price", GetType(Decimal))
@@ -145,6 +145,24 @@ Public Class DropDownTableButtonTests
         GetType(MyDataGrid).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Grid, New Object() {Message.Create(Grid.Handle, 256, IntPtr.Zero, IntPtr.Zero), Keys.Enter})
         Assert.AreEqual("Apricot", m_txt.Text)
         Assert.AreEqual(New Object() {"B2", "A3"}, lstPicked.ToArray())
+    End Sub
+
+    <Test> Public Sub KeyboardChoiceReturnsTheRowTheUserIsOn()
+        m_ddtb.ColumnName = "ID,Description,Price"
+        m_ddtb.ColumnSize = "60,150,80"
+        m_ddtb.NumberOfDecimalPlaces = enumNumberOfDecimalPlaces.Two
+        Ui.Click(m_ddtb)
+        Ui.Activate(Popup)
+        Assert.AreEqual("3" & ControlChars.NewLine & "records", PopupControl(Of Label)("lblRecord").Text)
+        ' The named table is shown through the pop-up's style: its widths, headers and number format.
+        Assert.AreEqual(150, Grid.GetCellBounds(2, 1).Width)
+        Assert.AreEqual("Price|", Grid.TableStyles("Items").GridColumnStyles(2).HeaderText)
+        Dim rect As Rectangle = Grid.GetCellBounds(2, 2)
+        Ui.Click(Grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+        Assert.AreEqual(2.5.ToString("#,####0.00"), Grid.Controls.OfType(Of DataGridTextBox)().Single(Function(t) t.Visible).Text)
+        Ui.Type("{ENTER}")
+        Assert.AreEqual("A3", m_txt.Text)
+
     End Sub
 
     <Test> Public Sub EmptyWhenLoadQueriesTheServer()

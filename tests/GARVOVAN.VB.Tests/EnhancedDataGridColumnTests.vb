@@ -45,6 +45,7 @@ Public Class EnhancedDataGridColumnTests
 
     <Test> Public Sub ColumnStylesAreFormattedHiddenAndUnhidden()
         Dim dt As DataTable = MakeTable()
+        dt.TableName = "Items"
         m_grid.DataSource = dt
         m_grid.NumberOfDecimalPlaces = enumNumberOfDecimalPlaces.Three
         Dim lstStyles As New ArrayList From {
@@ -55,7 +56,12 @@ Public Class EnhancedDataGridColumnTests
             m_grid.DataGridColumnStyle("Status", "Status", 90, FieldType:=EnhancedDataGrid.GridFieldType.grdComboBox, objCombo:=New Object() {"Open", "Closed"})}
         m_grid.ApplyColumnStyleSetting(lstStyles)
 
-        Dim cols As GridColumnStylesCollection = m_grid.TableStyles(0).GridColumnStyles
+        Dim cols As GridColumnStylesCollection = m_grid.TableStyles("Items").GridColumnStyles
+        ' The grid shows the named table through the style: its widths, and its format in the cell clicked.
+        Dim rect As Rectangle = m_grid.GetCellBounds(0, 1)
+        Assert.AreEqual(150, rect.Width)
+        Ui.Click(m_grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+        Assert.AreEqual(1234.5.ToString("#,####0.000"), m_grid.Controls.OfType(Of DataGridTextBox)().Single(Function(t) t.Visible).Text)
         Assert.AreEqual("#,####0.000", CType(cols(1), FormattableTextBoxColumn).Format)
         Assert.AreEqual("Price|", cols(1).HeaderText)
         Assert.AreEqual(HorizontalAlignment.Right, cols(1).Alignment)

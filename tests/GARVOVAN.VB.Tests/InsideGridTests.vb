@@ -77,8 +77,12 @@ Public Class InsideGridTests
         grid.CurrentCell = New DataGridCell(0, 1)
         grid.CurrentCell = New DataGridCell(0, 0)
         Ui.Pump()
-        CType(colItem.TextBox.Controls(0), MyButton).PerformClick()
+        Dim btnItem As MyButton = CType(colItem.TextBox.Controls(0), MyButton)
+        Ui.Click(btnItem)
         Dim frmGrid As frmDataGrid = Application.OpenForms.OfType(Of frmDataGrid)().Single()
+        ' 400 x 222, the width scaled as the form scales to the host's font.
+        Assert.AreEqual(222, frmGrid.Height)
+        Assert.GreaterOrEqual(frmGrid.Width, 400)
         Dim dgPopup As DataGrid = CType(Member(frmGrid, "dg"), DataGrid)
         dgPopup.CurrentCell = New DataGridCell(1, 0)
         Ui.Raise(dgPopup, "OnKeyDown", New KeyEventArgs(Keys.Space))

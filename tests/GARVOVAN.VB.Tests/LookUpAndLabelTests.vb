@@ -9,36 +9,69 @@ Public Class LookUpAndLabelTests
         Return dt
     End Function
 
-    <Test> Public Sub LookUpFindsByChosenColumnAndCopiesTheRow()
-        Dim txtCode As New TextBox(), txtName As New TextBox()
-        Dim btn As New LookUpTableButton()
+    ''' <summary>Hosts a look-up button for two boxes over MakeCustomers; its Find dialog, opened by a click, is handed to act.</summary>
+    Private Shared Sub WithFindDialog(ByVal txtCode As TextBox, ByVal txtName As TextBox, ByVal act As Action(Of LookUpTableButton, DataTable, Form))
+        Dim btn As New LookUpTableButton With {.Top = 60}
+        txtName.Top = 30
         Dim frm As Form = Ui.Host(btn, txtCode, txtName)
         Dim dt As DataTable = MakeCustomers()
         AddHandler btn.BeforeClick, Sub()
                                         btn.dTableLookUp = dt
                                         btn.objControl = New Control() {txtCode, txtName}
-                                        btn.FormSize = New Size(400, 300)
+                                        btn.FormSize = New Size(720, 530)
                                     End Sub
         Try
-            Ui.WithModal(Sub() btn.PerformClick(),
-                         Sub(frmFind)
-                             CType(Member(frmFind, "cmbSearchBy"), ComboBox).SelectedIndex = 1
-                             CType(Member(frmFind, "txtSearchBy"), TextBox).Text = "o'neil "
-                             CType(Member(frmFind, "btnFind"), Button).PerformClick()
-                             Assert.AreEqual(2, dt.DefaultView.Count)
-                             Dim grid As DataGrid = CType(Member(frmFind, "dtgSearchBy"), DataGrid)
-                             grid.CurrentCell = New DataGridCell(1, 0)
-                             CType(Member(frmFind, "btnSelect"), Button).PerformClick()
-                         End Sub)
-            Assert.IsTrue(btn.isRowSelected)
-            Assert.AreEqual("C3", txtCode.Text)
-            Assert.AreEqual("Bob O'Neil", txtName.Text)
-
-            Ui.WithModal(Sub() btn.PerformClick(), Sub(frmFind) frmFind.Close())
-            Assert.IsFalse(btn.isRowSelected)
+            Ui.WithModal(Sub() Ui.Click(btn), Sub(frmFind)
+                                                  Ui.Activate(frmFind)
+                                                  act(btn, dt, frmFind)
+                                              End Sub)
         Finally
             frm.Close()
         End Try
+    End Sub
+
+    <Test> Public Sub LookUpFindsByChosenColumnAndCopiesTheRow()
+        Dim txtCode As New TextBox(), txtName As New TextBox()
+        Dim btnLookUp As LookUpTableButton = Nothing
+        WithFindDialog(txtCode, txtName, Sub(btn, dt, frmFind)
+                                             btnLookUp = btn
+                                             Ui.Type("+{TAB}", "{DOWN}")
+                                             ' Mono's SendKeys types no apostrophe, so the text is put in the box.
+                                             frmFind.Controls("txtSearchBy").Text = "o'neil "
+                                             Ui.Click(frmFind.Controls("btnFind"))
+                                             Assert.AreEqual(2, dt.DefaultView.Count)
+                                             Dim grid As DataGrid = CType(frmFind.Controls("dtgSearchBy"), DataGrid)
+                                             Dim rect As Rectangle = grid.GetCellBounds(1, 0)
+                                             Ui.Click(grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+                                             Ui.Click(frmFind.Controls("btnSelect"))
+                                         End Sub)
+        Assert.IsTrue(btnLookUp.isRowSelected)
+        Assert.AreEqual("C3", txtCode.Text)
+        Assert.AreEqual("Bob O'Neil", txtName.Text)
+    End Sub
+
+    <Test> Public Sub LookUpSelectAfterASearchThatFoundNothingKeepsTheBoxes()
+        Dim txtCode As New TextBox With {.Text = "C1"}, txtName As New TextBox With {.Text = "Ann Smith"}
+        Dim btnLookUp As LookUpTableButton = Nothing
+        Dim strSaid As String = Nothing
+        Dim bolStillOpen As Boolean
+        WithFindDialog(txtCode, txtName, Sub(btn, dt, frmFind)
+                                             btnLookUp = btn
+                                             Ui.Type("zzz", "{ENTER}")
+                                             Assert.AreEqual(0, dt.DefaultView.Count)
+                                             Ui.WithModal(Sub() Ui.Click(frmFind.Controls("btnSelect")),
+                                                          Sub(box)
+                                                              strSaid = CStr(Member(box, "msgbox_text"))
+                                                              box.DialogResult = DialogResult.OK
+                                                          End Sub)
+                                             bolStillOpen = frmFind.Visible
+                                             frmFind.Close()
+                                         End Sub)
+        Assert.AreEqual("Please Choose The Record", strSaid)
+        Assert.IsTrue(bolStillOpen)
+        Assert.IsFalse(btnLookUp.isRowSelected)
+        Assert.AreEqual("C1", txtCode.Text)
+        Assert.AreEqual("Ann Smith", txtName.Text)
     End Sub
 
     <Test> Public Sub LabelTypesSetFontAndColourAndAutoFormatOnCreation()

@@ -8,12 +8,55 @@ Public Module Ui
             frm.Controls.Add(ctl)
         Next
         frm.Show()
-        Pump()
+        Activate(frm)
         Return frm
     End Function
 
     Public Sub Pump()
         For i As Integer = 1 To 5
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XDefaultRootWindow Lib "libX11" (ByVal display As IntPtr) As IntPtr
+    Private Declare Ansi Function XInternAtom Lib "libX11" (ByVal display As IntPtr, ByVal name As String, ByVal onlyIfExists As Boolean) As IntPtr
+    Private Declare Function XChangeProperty Lib "libX11" (ByVal display As IntPtr, ByVal window As IntPtr, ByVal [property] As IntPtr, ByVal type As IntPtr, ByVal format As Integer, ByVal mode As Integer, ByRef data As IntPtr, ByVal count As Integer) As Integer
+    Private Declare Function XFlush Lib "libX11" (ByVal display As IntPtr) As Integer
+    Private Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal screen As Integer, ByVal x As Integer, ByVal y As Integer, ByVal delay As IntPtr) As Integer
+    Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal button As Integer, ByVal isPress As Boolean, ByVal delay As IntPtr) As Integer
+    Private s_display As IntPtr
+
+    ''' <summary>Names frm the active window on the root window, as a window manager would; Mono's SendKeys types into it.</summary>
+    Public Sub Activate(ByVal frm As Form)
+        If s_display = IntPtr.Zero Then s_display = XOpenDisplay(IntPtr.Zero)
+        Dim window As IntPtr = frm.Handle
+        XChangeProperty(s_display, XDefaultRootWindow(s_display), XInternAtom(s_display, "_NET_ACTIVE_WINDOW", False), New IntPtr(33), 32, 0, window, 1)
+        XFlush(s_display)
+        Pump()
+    End Sub
+
+    ''' <summary>Types keys (SendKeys syntax) into the active form, each string once the one before has been handled.</summary>
+    Public Sub Type(ByVal ParamArray keys() As String)
+        Dim steps As New List(Of Action)
+        For Each strKeys As String In keys
+            steps.Add(Sub() SendKeys.Send(strKeys))
+        Next
+        steps.Add(Sub() Pump())
+        steps.Add(Sub() Pump())
+        InLoop(steps.ToArray())
+    End Sub
+
+    ''' <summary>Clicks a point of ctl (its middle unless given) with the left button, through the X server as the mouse does.</summary>
+    Public Sub Click(ByVal ctl As Control, Optional ByVal pt As Point? = Nothing)
+        If s_display = IntPtr.Zero Then s_display = XOpenDisplay(IntPtr.Zero)
+        Dim ptScreen As Point = ctl.PointToScreen(If(pt, New Point(ctl.Width \ 2, ctl.Height \ 2)))
+        XTestFakeMotionEvent(s_display, -1, ptScreen.X, ptScreen.Y, IntPtr.Zero)
+        XTestFakeButtonEvent(s_display, 1, True, IntPtr.Zero)
+        XTestFakeButtonEvent(s_display, 1, False, IntPtr.Zero)
+        XFlush(s_display)
+        For i As Integer = 1 To 10
+            Threading.Thread.Sleep(20)
             Application.DoEvents()
         Next
     End Sub
@@ -73,13 +116,14 @@ Public Module Ui
         If exStep IsNot Nothing Then Throw New TargetInvocationException(exStep)
     End Sub
 
-    ''' <summary>Runs show, which opens a modal form; once it is up, act runs on it (and should close it).</summary>
+    ''' <summary>Runs show, which opens a modal form; once it is up, act runs on it (and should close it). Forms already open are passed over.</summary>
     Public Sub WithModal(ByVal show As Action, ByVal act As Action(Of Form))
         Dim frmSeen As Form = Nothing
         Dim exAct As Exception = Nothing
+        Dim frmsOpen As Form() = Application.OpenForms.Cast(Of Form)().ToArray()
         Dim tmr As New Timer With {.Interval = 100}
         AddHandler tmr.Tick, Sub()
-                                 Dim frm As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
+                                 Dim frm As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso Not frmsOpen.Contains(f))
                                  If frm Is Nothing Then Return
                                  tmr.Stop()
                                  frmSeen = frm
