@@ -1,4 +1,5 @@
 using System;
+using System.Drawing;
 using System.Windows.Forms;
 using GARVOVAN.ComponentLib;
 using NUnit.Framework;
@@ -51,20 +52,22 @@ namespace GARVOVAN.Tests
 			string strNotFound = null;
 			cbo.NotFounded += s => strNotFound = s;
 
-			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.B));
-			cbo.Text = "ba";
+			Ui.InLoop(() => cbo.Focus(), () => { });
+			Ui.Type("b", "a");
 			Assert.That(cbo.Text, Is.EqualTo("Banana"));
 			Assert.That(cbo.SelectionStart, Is.EqualTo(2));
 			Assert.That(cbo.SelectionLength, Is.EqualTo(4));
 
-			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Back));
-			cbo.Text = "Cherry";
-			Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Return));
-			Assert.That(strNotFound, Is.EqualTo("Cherry"));
+			Ui.Type("{BACKSPACE}", "z", "{ENTER}");
+			Assert.That(strNotFound, Is.EqualTo("Baz"));
+			Assert.That(m_frm.ActiveControl, Is.SameAs(cbo));
 
-			Assert.That(Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.True);
+			cbo.Select(0, 0);
+			Ui.Key(cbo, "Delete");
+			Assert.That(cbo.Text, Is.EqualTo("Baz"));
 			cbo.DisableDELKey = false;
-			Assert.That(Ui.Raise(cbo, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.False);
+			Ui.Key(cbo, "Delete");
+			Assert.That(cbo.Text, Is.EqualTo("az"));
 
 			cbo.Text = "Apple";
 			Assert.That(Ui.PressEnter(cbo), Is.SameAs(txtNext));
@@ -102,10 +105,15 @@ namespace GARVOVAN.Tests
 			cbo.SelectedIndex = 0;
 			Ui.InLoop(() => m_frm.Controls[1].Focus(), () => cbo.Focus(), () => { });
 			Assert.That(cbo.m_intLastIndex, Is.EqualTo(0));
-			cbo.SelectedIndex = 1;
-			Ui.Raise(cbo, "OnSelectionChangeCommitted", EventArgs.Empty);
+			// Picking Banana in the list puts Apple back; Mono commits a pick only from the mouse.
+			bool bolCommitted = false;
+			cbo.SelectionChangeCommitted += (s, e) => bolCommitted = true;
+			cbo.Height = 80;
+			Ui.Click(cbo, new Point(10, cbo.Height - cbo.ItemHeight * 3 / 2));
+			Assert.That(bolCommitted, Is.True);
 			Assert.That(cbo.SelectedIndex, Is.EqualTo(0));
-			Assert.That(Ui.Raise(cbo, "OnKeyPress", new KeyPressEventArgs('x')).Handled, Is.True);
+			Ui.Type("x");
+			Assert.That(cbo.Text, Is.EqualTo("Apple"));
 		}
 
 		[Test]
@@ -114,12 +122,12 @@ namespace GARVOVAN.Tests
 			EnhancedCheckBox chk = new EnhancedCheckBox();
 			TextBox txtNext = new TextBox();
 			m_frm = Ui.Host(chk, txtNext);
-			Ui.Raise(chk, "OnClick", EventArgs.Empty);
+			Ui.Click(chk);
 			Assert.That(chk.Checked, Is.True);
 			chk.DisableEdit = true;
-			Ui.Raise(chk, "OnClick", EventArgs.Empty);
+			Ui.Click(chk);
+			Ui.Type(" ");
 			Assert.That(chk.Checked, Is.True);
-			Assert.That(Ui.Raise(chk, "OnKeyPress", new KeyPressEventArgs(' ')).Handled, Is.True);
 			Assert.That(Ui.PressEnter(chk), Is.SameAs(txtNext));
 		}
 
@@ -135,6 +143,7 @@ namespace GARVOVAN.Tests
 			dtp.Value = new DateTime(2024, 3, 5);
 			dtp.DisableEdit = true;
 			Ui.InLoop(() => dtp.Focus(), () => { });
+			// Mono's picker raises no CloseUp, so the close of the calendar is raised here.
 			dtp.Value = new DateTime(2025, 1, 1);
 			Ui.Raise(dtp, "OnCloseUp", EventArgs.Empty);
 			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2024, 3, 5)));

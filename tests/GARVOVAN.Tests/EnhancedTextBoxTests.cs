@@ -40,11 +40,12 @@ namespace GARVOVAN.Tests
 				txt.Focus();
 				Ui.Pump();
 				Assert.That(txt.Text, Is.EqualTo(1234.5.ToString("G")));
-				Assert.That(Ui.Raise(txt, "OnKeyPress", new KeyPressEventArgs('x')).Handled, Is.True);
-				Assert.That(Ui.Raise(txt, "OnKeyPress", new KeyPressEventArgs('7')).Handled, Is.False);
+				txt.Select(txt.TextLength, 0);
+				Ui.Type("x", "7");
+				Assert.That(txt.Text, Is.EqualTo(1234.57.ToString("G")));
 				txtNext.Focus();
 				Ui.Pump();
-				Assert.That(txt.Text, Is.EqualTo(1234.5.ToString("N3")));
+				Assert.That(txt.Text, Is.EqualTo(1234.57.ToString("N3")));
 			}
 			finally { frm.Close(); }
 		}
@@ -60,9 +61,14 @@ namespace GARVOVAN.Tests
 				Assert.That(txt.ToolTipText, Is.EqualTo("Customer code"));
 				Assert.That(Ui.PressEnter(txt), Is.SameAs(txtNext));
 
+				txt.Text = "C01";
+				Ui.InLoop(() => txt.Focus(), () => txt.Select(0, 0));
+				Ui.Key(txt, "Delete");
+				Assert.That(txt.Text, Is.EqualTo("01"));
 				txt.DisableEdit = true;
-				Assert.That(Ui.Raise(txt, "OnKeyPress", new KeyPressEventArgs('a')).Handled, Is.True);
-				Assert.That(Ui.Raise(txt, "OnKeyDown", new KeyEventArgs(Keys.Delete)).Handled, Is.True);
+				Ui.Type("a");
+				Ui.Key(txt, "Delete");
+				Assert.That(txt.Text, Is.EqualTo("01"));
 				Assert.That(Ui.PressEnter(txt), Is.SameAs(txtNext));
 
 				txt.DisableEdit = false;

@@ -30,6 +30,21 @@ namespace GARVOVAN.Tests
 		[DllImport("libX11")] static extern int XFlush(IntPtr display);
 		[DllImport("libXtst.so.6")] static extern int XTestFakeMotionEvent(IntPtr display, int screen, int x, int y, IntPtr delay);
 		[DllImport("libXtst.so.6")] static extern int XTestFakeButtonEvent(IntPtr display, int button, bool isPress, IntPtr delay);
+		[DllImport("libXtst.so.6")] static extern int XTestFakeKeyEvent(IntPtr display, int keycode, bool isPress, IntPtr delay);
+		[DllImport("libX11")] static extern int XKeysymToKeycode(IntPtr display, IntPtr keysym);
+		[DllImport("libX11")] static extern IntPtr XStringToKeysym(string name);
+
+		/// <summary>Presses and releases a key, by X keysym name, through the X server as the keyboard does.</summary>
+		public static void Key(Control ctl, string strKeysym)
+		{
+			Point pt = ctl.PointToScreen(new Point(ctl.Width / 2, ctl.Height / 2));
+			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
+			int keycode = XKeysymToKeycode(s_display, XStringToKeysym(strKeysym));
+			XTestFakeKeyEvent(s_display, keycode, true, IntPtr.Zero);
+			XTestFakeKeyEvent(s_display, keycode, false, IntPtr.Zero);
+			XFlush(s_display);
+			for (int i = 0; i < 10; i++) { System.Threading.Thread.Sleep(20); Application.DoEvents(); }
+		}
 		static IntPtr s_display;
 
 		/// <summary>
@@ -61,10 +76,10 @@ namespace GARVOVAN.Tests
 			InLoop(keys.Select(k => (Action)(() => SendKeys.Send(k))).Concat(new Action[] { () => { }, () => { } }).ToArray());
 		}
 
-		/// <summary>Clicks a control's middle with the left button through the X server, as the mouse does.</summary>
-		public static void Click(Control ctl)
+		/// <summary>Clicks a point of a control (its middle unless given) with the left button through the X server, as the mouse does.</summary>
+		public static void Click(Control ctl, Point? ptAt = null)
 		{
-			Point pt = ctl.PointToScreen(new Point(ctl.Width / 2, ctl.Height / 2));
+			Point pt = ctl.PointToScreen(ptAt ?? new Point(ctl.Width / 2, ctl.Height / 2));
 			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
 			XTestFakeButtonEvent(s_display, 1, true, IntPtr.Zero);
 			XTestFakeButtonEvent(s_display, 1, false, IntPtr.Zero);
