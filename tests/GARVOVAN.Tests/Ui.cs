@@ -40,10 +40,13 @@ namespace GARVOVAN.Tests
 			Point pt = ctl.PointToScreen(new Point(ctl.Width / 2, ctl.Height / 2));
 			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
 			int keycode = XKeysymToKeycode(s_display, XStringToKeysym(strKeysym));
-			XTestFakeKeyEvent(s_display, keycode, true, IntPtr.Zero);
-			XTestFakeKeyEvent(s_display, keycode, false, IntPtr.Zero);
-			XFlush(s_display);
-			for (int i = 0; i < 10; i++) { System.Threading.Thread.Sleep(20); Application.DoEvents(); }
+			// The key is handled inside a real message loop, which runs the command-key processing.
+			InLoop(() =>
+			{
+				XTestFakeKeyEvent(s_display, keycode, true, IntPtr.Zero);
+				XTestFakeKeyEvent(s_display, keycode, false, IntPtr.Zero);
+				XFlush(s_display);
+			}, Pump, Pump);
 		}
 		static IntPtr s_display;
 

@@ -58,9 +58,12 @@ Public Class DropDownTableButtonTests
         Return CType(Member(Popup, strName), T)
     End Function
 
+    ''' <summary>Clicks the drop-down button; the pop-up it opens becomes the active window.</summary>
     Private Sub ClickButton()
-        CType(Member(m_ddtb, "btn"), Button).PerformClick()
-        Ui.Pump()
+        Ui.Click(m_ddtb)
+        For Each frm As Form In New Form() {Popup, CType(Member(m_ddtb, "m_objfrmTreeView"), Form)}
+            If frm.Visible Then Ui.Activate(frm)
+        Next
     End Sub
 
     <Test> Public Sub ClickOrF4OpensTheGridUnderTheBoxAndASecondCloses()
@@ -75,7 +78,9 @@ Public Class DropDownTableButtonTests
         ClickButton()
         Assert.IsFalse(Popup.Visible)
 
-        Ui.Raise(m_txt, "OnKeyDown", New KeyEventArgs(Keys.F4))
+        Ui.Activate(m_frm)
+        Ui.InLoop(Sub() m_txt.Focus())
+        Ui.Key(m_txt, "F4")
         Assert.IsTrue(Popup.Visible)
     End Sub
 
@@ -134,15 +139,15 @@ Public Class DropDownTableButtonTests
                                       End Sub
         m_ddtb.ReturnColumnIndex = 1
         ClickButton()
-        Grid.CurrentCell = New DataGridCell(1, 0)
-        Ui.Raise(Grid, "OnKeyDown", New KeyEventArgs(Keys.Space))
+        Ui.ClickCell(Grid, 1, 1)
+        Ui.Type(" ")
         Assert.AreEqual("", m_txt.Text)
         Assert.IsFalse(Popup.Visible)
 
         bolCancel = False
         ClickButton()
-        Grid.CurrentCell = New DataGridCell(2, 0)
-        GetType(MyDataGrid).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Grid, New Object() {Message.Create(Grid.Handle, 256, IntPtr.Zero, IntPtr.Zero), Keys.Enter})
+        Ui.ClickCell(Grid, 2, 1)
+        Ui.Type("{ENTER}")
         Assert.AreEqual("Apricot", m_txt.Text)
         Assert.AreEqual(New Object() {"B2", "A3"}, lstPicked.ToArray())
     End Sub
@@ -151,14 +156,12 @@ Public Class DropDownTableButtonTests
         m_ddtb.ColumnName = "ID,Description,Price"
         m_ddtb.ColumnSize = "60,150,80"
         m_ddtb.NumberOfDecimalPlaces = enumNumberOfDecimalPlaces.Two
-        Ui.Click(m_ddtb)
-        Ui.Activate(Popup)
+        ClickButton()
         Assert.AreEqual("3" & ControlChars.NewLine & "records", PopupControl(Of Label)("lblRecord").Text)
         ' The named table is shown through the pop-up's style: its widths, headers and number format.
         Assert.AreEqual(150, Grid.GetCellBounds(2, 1).Width)
         Assert.AreEqual("Price|", Grid.TableStyles("Items").GridColumnStyles(2).HeaderText)
-        Dim rect As Rectangle = Grid.GetCellBounds(2, 2)
-        Ui.Click(Grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+        Ui.ClickCell(Grid, 2, 2)
         Assert.AreEqual(2.5.ToString("#,####0.00"), Grid.Controls.OfType(Of DataGridTextBox)().Single(Function(t) t.Visible).Text)
         Ui.Type("{ENTER}")
         Assert.AreEqual("A3", m_txt.Text)
@@ -178,9 +181,8 @@ Public Class DropDownTableButtonTests
         Assert.AreEqual(2, dtLoaded.Columns.Count)
         Assert.AreEqual(0, dtLoaded.Rows.Count)
 
-        Dim txtFilter As TextBox = PopupControl(Of TextBox)("txtFilter")
-        txtFilter.Text = "ap"
-        Ui.Raise(txtFilter, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+        Ui.Type("ap", "{ENTER}")
         Assert.AreEqual(2, CType(m_ddtb.DataSource, DataTable).Rows.Count)
         ClickButton()
 
@@ -216,21 +218,23 @@ Public Class DropDownTableButtonTests
         Assert.AreEqual("ROOT - All", trv.Nodes(0).Text)
         Assert.AreEqual("FRU - Fruit", trv.SelectedNode.Text)
 
-        CType(Member(frmTree, "btnExpandAll"), Button).PerformClick()
+        Ui.Click(CType(Member(frmTree, "btnExpandAll"), Button))
         Assert.IsTrue(trv.Nodes(0).Nodes(0).IsExpanded)
-        CType(Member(frmTree, "btnCollapseAll"), Button).PerformClick()
+        Ui.Click(CType(Member(frmTree, "btnCollapseAll"), Button))
         Assert.IsFalse(trv.Nodes(0).IsExpanded)
 
-        CType(Member(frmTree, "txtKeyWord"), TextBox).Text = "ap"
+        Ui.Click(CType(Member(frmTree, "txtKeyWord"), TextBox))
+        Ui.Type("ap")
         Dim btnNext As Button = CType(Member(frmTree, "btnNext"), Button)
         Dim lstFound As New List(Of String)
         For i As Integer = 1 To 3
-            btnNext.PerformClick()
+            Ui.Click(btnNext)
             lstFound.Add(trv.SelectedNode.Text)
         Next
         Assert.AreEqual(New String() {"APL - Apple", "APR - Apricot", "APL - Apple"}, lstFound.ToArray())
 
-        Ui.Raise(trv, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Ui.ClickNode(trv.SelectedNode)
+        Ui.Type("{ENTER}")
         Assert.AreEqual("APL", m_txt.Text)
         Assert.AreEqual(New String() {"Apple"}, lstPicked.ToArray())
         Assert.IsFalse(frmTree.Visible)
@@ -244,7 +248,7 @@ Public Class DropDownTableButtonTests
         m_ddtb.EmptyWhenLoad = True
         m_ddtb.DataObject = New SqlCommand("SELECT strID, strDescription, strDimensionID FROM Dim", cn)
         ' The empty tree cannot be built: p_GetAllIDInString takes a character off an empty list.
-        Assert.Catch(Of Exception)(Sub() ClickButton())
+        Assert.Catch(Of Exception)(Sub() CType(Member(m_ddtb, "btn"), Button).PerformClick())
         Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
         Assert.AreEqual(3, CType(m_ddtb.DataSource, DataTable).Columns.Count)
         Assert.AreEqual("SELECT TOP 0 strID, strDescription, strDimensionID FROM Dim", m_ddtb.DataObject.CommandText)

@@ -39,11 +39,6 @@ Public Class EnhancedDataGrid2Tests
         m_frm.Close()
     End Sub
 
-    Private Function Key(ByVal keyData As Keys) As Boolean
-        Dim args() As Object = {Message.Create(m_grid.Handle, &H100, IntPtr.Zero, IntPtr.Zero), keyData}
-        Return CBool(GetType(EnhancedDataGrid2).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(m_grid, args))
-    End Function
-
     Private Function Column(ByVal intIndex As Integer) As EnhancedDataGridTextColumn
         Return CType(m_style.GridColumnStyles(intIndex), EnhancedDataGridTextColumn)
     End Function
@@ -70,26 +65,28 @@ Public Class EnhancedDataGrid2Tests
         Dim bolCancel As Boolean = True
         AddHandler m_grid.RowColumnDeleting, Sub(e) e.Cancel = bolCancel
 
-        Assert.IsTrue(Key(Keys.Control Or Keys.N))
+        Ui.ClickCell(m_grid, 0, 1)
+        Ui.Type("^n")
         Assert.AreEqual(3, m_dv.Count)
         Assert.IsTrue(m_dv(2).IsNew)
         m_dv(2).CancelEdit()
 
-        m_grid.CurrentCell = New DataGridCell(0, 1)
-        Key(Keys.Control Or Keys.Delete)
+        Ui.ClickCell(m_grid, 0, 1)
+        Ui.Key(m_grid, "Delete", "Control_L")
         Assert.AreEqual(2, m_dt.Rows.Count)
         bolCancel = False
-        Assert.IsTrue(Key(Keys.Control Or Keys.Delete))
+        Ui.Key(m_grid, "Delete", "Control_L")
         Assert.AreEqual(1, m_dt.Rows.Count)
         Assert.AreEqual("Nut", m_dt.Rows(0)("Item"))
         Assert.AreEqual(New String() {"deleted"}, lstEvents.ToArray())
         Assert.IsFalse(m_dv.AllowDelete)
 
-        Key(Keys.Delete)
+        Ui.Key(m_grid, "Delete")
         Assert.IsFalse(m_dv.AllowDelete)
+        ' A click on the row header selects the row; Delete then may delete it.
         Dim rectRow As Rectangle = m_grid.GetCellBounds(0, 0)
-        Ui.Raise(m_grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 3, rectRow.Y + 3, 0))
-        Key(Keys.Delete)
+        Ui.Click(m_grid, New Point(3, rectRow.Y + 3))
+        Ui.Key(m_grid, "Delete")
         Assert.IsTrue(m_dv.AllowDelete)
     End Sub
 

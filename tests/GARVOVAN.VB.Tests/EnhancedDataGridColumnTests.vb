@@ -58,9 +58,8 @@ Public Class EnhancedDataGridColumnTests
 
         Dim cols As GridColumnStylesCollection = m_grid.TableStyles("Items").GridColumnStyles
         ' The grid shows the named table through the style: its widths, and its format in the cell clicked.
-        Dim rect As Rectangle = m_grid.GetCellBounds(0, 1)
-        Assert.AreEqual(150, rect.Width)
-        Ui.Click(m_grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+        Assert.AreEqual(150, m_grid.GetCellBounds(0, 1).Width)
+        Ui.ClickCell(m_grid, 0, 1)
         Assert.AreEqual(1234.5.ToString("#,####0.000"), m_grid.Controls.OfType(Of DataGridTextBox)().Single(Function(t) t.Visible).Text)
         Assert.AreEqual("#,####0.000", CType(cols(1), FormattableTextBoxColumn).Format)
         Assert.AreEqual("Price|", cols(1).HeaderText)

@@ -40,9 +40,7 @@ Public Class LookUpAndLabelTests
                                              frmFind.Controls("txtSearchBy").Text = "o'neil "
                                              Ui.Click(frmFind.Controls("btnFind"))
                                              Assert.AreEqual(2, dt.DefaultView.Count)
-                                             Dim grid As DataGrid = CType(frmFind.Controls("dtgSearchBy"), DataGrid)
-                                             Dim rect As Rectangle = grid.GetCellBounds(1, 0)
-                                             Ui.Click(grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+                                             Ui.ClickCell(CType(frmFind.Controls("dtgSearchBy"), DataGrid), 1, 0)
                                              Ui.Click(frmFind.Controls("btnSelect"))
                                          End Sub)
         Assert.IsTrue(btnLookUp.isRowSelected)

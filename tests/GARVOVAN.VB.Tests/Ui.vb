@@ -25,6 +25,9 @@ Public Module Ui
     Private Declare Function XFlush Lib "libX11" (ByVal display As IntPtr) As Integer
     Private Declare Function XTestFakeMotionEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal screen As Integer, ByVal x As Integer, ByVal y As Integer, ByVal delay As IntPtr) As Integer
     Private Declare Function XTestFakeButtonEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal button As Integer, ByVal isPress As Boolean, ByVal delay As IntPtr) As Integer
+    Private Declare Function XTestFakeKeyEvent Lib "libXtst.so.6" (ByVal display As IntPtr, ByVal keycode As Integer, ByVal isPress As Boolean, ByVal delay As IntPtr) As Integer
+    Private Declare Function XKeysymToKeycode Lib "libX11" (ByVal display As IntPtr, ByVal keysym As IntPtr) As Integer
+    Private Declare Ansi Function XStringToKeysym Lib "libX11" (ByVal name As String) As IntPtr
     Private s_display As IntPtr
 
     ''' <summary>Names frm the active window on the root window, as a window manager would; Mono's SendKeys types into it.</summary>
@@ -49,11 +52,46 @@ Public Module Ui
 
     ''' <summary>Clicks a point of ctl (its middle unless given) with the left button, through the X server as the mouse does.</summary>
     Public Sub Click(ByVal ctl As Control, Optional ByVal pt As Point? = Nothing)
+        PointAt(ctl, pt)
+        XTestFakeButtonEvent(s_display, 1, True, IntPtr.Zero)
+        XTestFakeButtonEvent(s_display, 1, False, IntPtr.Zero)
+        Settle()
+    End Sub
+
+    ''' <summary>Presses a key, by X keysym name, with any modifier keys held (such as Control_L), through the X server as the keyboard does; the pointer rests on ctl, whose window takes the key.</summary>
+    Public Sub Key(ByVal ctl As Control, ByVal strKeysym As String, ByVal ParamArray modifiers() As String)
+        PointAt(ctl, Nothing)
+        Dim keycodes As New List(Of Integer)(modifiers.Concat(New String() {strKeysym}).Select(Function(k) XKeysymToKeycode(s_display, XStringToKeysym(k))))
+        ' Keys are handled inside a real message loop, which runs the command-key processing.
+        InLoop(Sub()
+                   For Each keycode As Integer In keycodes
+                       XTestFakeKeyEvent(s_display, keycode, True, IntPtr.Zero)
+                   Next
+                   For Each keycode As Integer In Enumerable.Reverse(keycodes)
+                       XTestFakeKeyEvent(s_display, keycode, False, IntPtr.Zero)
+                   Next
+                   XFlush(s_display)
+               End Sub, Sub() Pump(), Sub() Pump())
+    End Sub
+
+    ''' <summary>Clicks a cell of a data grid, a little inside its left edge.</summary>
+    Public Sub ClickCell(ByVal grid As DataGrid, ByVal intRow As Integer, ByVal intColumn As Integer)
+        Dim rect As Rectangle = grid.GetCellBounds(intRow, intColumn)
+        Click(grid, New Point(rect.X + 5, rect.Y + rect.Height \ 2))
+    End Sub
+
+    ''' <summary>Clicks a tree node's text.</summary>
+    Public Sub ClickNode(ByVal node As TreeNode)
+        Click(node.TreeView, New Point(node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height \ 2))
+    End Sub
+
+    Private Sub PointAt(ByVal ctl As Control, ByVal pt As Point?)
         If s_display = IntPtr.Zero Then s_display = XOpenDisplay(IntPtr.Zero)
         Dim ptScreen As Point = ctl.PointToScreen(If(pt, New Point(ctl.Width \ 2, ctl.Height \ 2)))
         XTestFakeMotionEvent(s_display, -1, ptScreen.X, ptScreen.Y, IntPtr.Zero)
-        XTestFakeButtonEvent(s_display, 1, True, IntPtr.Zero)
-        XTestFakeButtonEvent(s_display, 1, False, IntPtr.Zero)
+    End Sub
+
+    Private Sub Settle()
         XFlush(s_display)
         For i As Integer = 1 To 10
             Threading.Thread.Sleep(20)
