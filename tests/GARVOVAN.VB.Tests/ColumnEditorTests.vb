@@ -45,17 +45,17 @@ Public Class ColumnEditorTests
         Dim cols = ApplyStyles(m_grid.DataGridColumnStyle("Code", "Code", 80),
                                m_grid.DataGridColumnStyle("Due", "Due", 120, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdDateTimePicker))
         Dim colDate As DataGridDTPColumn = CType(cols(1), DataGridDTPColumn)
-        m_grid.CurrentCell = New DataGridCell(0, 1)
-        Ui.Pump()
+        Ui.ClickCell(m_grid, 0, 1)
         Assert.IsTrue(colDate.ColumnDTP.Visible)
         Assert.AreEqual(New DateTime(2024, 3, 5), colDate.ColumnDTP.Value.Date)
 
-        m_grid.CurrentCell = New DataGridCell(1, 1)
-        Ui.Pump()
+        Ui.ClickCell(m_grid, 1, 1)
         Assert.AreEqual(Today, colDate.ColumnDTP.Value.Date)
-        colDate.ColumnDTP.Value = New DateTime(2025, 12, 1)
-        Ui.Raise(colDate.ColumnDTP, "OnLeave", EventArgs.Empty)
-        Assert.AreEqual(New DateTime(2025, 12, 1), m_dt.Rows(1)("Due"))
+        ' The day part, clicked, takes the typed 15; leaving the cell writes the date back.
+        Ui.Click(colDate.ColumnDTP, New Point(6, colDate.ColumnDTP.Height \ 2))
+        Ui.Type("1", "5")
+        Ui.ClickCell(m_grid, 1, 0)
+        Assert.AreEqual(New DateTime(Today.Year, Today.Month, 15), m_dt.Rows(1)("Due"))
         Assert.IsFalse(colDate.ColumnDTP.Visible)
     End Sub
 
@@ -63,15 +63,12 @@ Public Class ColumnEditorTests
         Dim cols = ApplyStyles(m_grid.DataGridColumnStyle("Code", "Code", 80),
                                m_grid.DataGridColumnStyle("Link", "Link", 120, FieldType:=EnhancedDataGrid.GridFieldType.grdHyperlink))
         Dim colLink As DataGridHyperlinkColumn = CType(cols(1), DataGridHyperlinkColumn)
-        m_grid.CurrentCell = New DataGridCell(0, 1)
-        Ui.Pump()
+        Ui.ClickCell(m_grid, 0, 1)
         Assert.AreEqual("www.a.org", colLink.ColumnHlink.Text)
-        Ui.Raise(colLink.ColumnHlink, "OnClick", EventArgs.Empty)
-        For Each c As Char In "/x" & ChrW(8) & "doc"
-            Ui.Raise(colLink.ColumnHlink, "OnKeyPress", New KeyPressEventArgs(c))
-        Next
+        Ui.Click(colLink.ColumnHlink)
+        Ui.Type("/x", "{BACKSPACE}", "doc")
         Assert.AreEqual("www.a.org/doc", colLink.ColumnHlink.Text)
-        Ui.Raise(colLink.ColumnHlink, "OnLeave", EventArgs.Empty)
+        Ui.ClickCell(m_grid, 1, 0)
         Assert.AreEqual("www.a.org/doc", m_dt.Rows(0)("Link"))
     End Sub
 
@@ -79,13 +76,14 @@ Public Class ColumnEditorTests
         Dim cols = ApplyStyles(m_grid.DataGridColumnStyle("Code", "Code", 80),
                                m_grid.DataGridColumnStyle("Unit", "Unit", 120, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdComboBox, objCombo:=New Object() {"pcs", "kg", "box"}))
         Dim colCombo As DataGridComboBoxColumn = CType(cols(1), DataGridComboBoxColumn)
-        m_grid.CurrentCell = New DataGridCell(1, 1)
-        Ui.Pump()
-        Assert.IsTrue(colCombo.ColumnComboBox.Visible)
-        Assert.AreEqual("kg", colCombo.ColumnComboBox.Text)
-        colCombo.ColumnComboBox.SelectedIndex = 2
-        Ui.Raise(colCombo.ColumnComboBox, "OnSelectionChangeCommitted", EventArgs.Empty)
-        Ui.Raise(colCombo.ColumnComboBox, "OnLeave", EventArgs.Empty)
+        Ui.ClickCell(m_grid, 1, 1)
+        Dim cbo As ComboBox = colCombo.ColumnComboBox
+        Assert.IsTrue(cbo.Visible)
+        Assert.AreEqual("kg", cbo.Text)
+        ' Opens the list with its arrow and picks its third item, then leaves the cell.
+        Ui.Click(cbo, New Point(cbo.Width - 5, cbo.Height \ 2))
+        Ui.Click(cbo, New Point(10, cbo.Height + cbo.ItemHeight * 5 \ 2))
+        Ui.ClickCell(m_grid, 1, 0)
         Assert.AreEqual("box", m_dt.Rows(1)("Unit"))
         Assert.IsFalse(colCombo.ColumnComboBox.Visible)
     End Sub
@@ -96,14 +94,10 @@ Public Class ColumnEditorTests
         Dim lstClicks As New List(Of Point)
         AddHandler colButton.Click, Sub(s, e) lstClicks.Add(New Point(e.Row, e.Column))
 
-        For Each cell As Point In {New Point(2, 1), New Point(1, 0)}
-            Dim rect As Rectangle = grid.GetCellBounds(cell.X, cell.Y)
-            Dim args As New MouseEventArgs(MouseButtons.Left, 1, rect.X + 5, rect.Y + 5, 0)
-            Ui.Raise(grid, "OnMouseDown", args)
-            Ui.Raise(grid, "OnMouseUp", args)
-        Next
+        Ui.ClickCell(grid, 2, 1)
+        Ui.ClickCell(grid, 1, 0)
         Dim rectHeader As Rectangle = grid.GetCellBounds(0, 1)
-        Ui.Raise(grid, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, rectHeader.X + 5, rectHeader.Y - 5, 0))
+        Ui.Click(grid, New Point(rectHeader.X + 5, rectHeader.Y - 5))
         Assert.AreEqual(New Point() {New Point(2, 1)}, lstClicks.ToArray())
 
         Using bmp As New Bitmap(grid.Width, grid.Height)
@@ -124,12 +118,12 @@ Public Class ColumnEditorTests
     End Sub
 
     <Test> Public Sub MyDataGridRaisesEnterPressed()
-        Dim grid As New MyDataGrid()
+        Dim grid As New MyDataGrid With {.Width = 400, .Height = 200, .Top = 310, .DataSource = m_dt}
+        m_frm.Controls.Add(grid)
         Dim intPressed As Integer = 0
         AddHandler grid.EnterPressed, Sub() intPressed += 1
-        Dim method As MethodInfo = GetType(MyDataGrid).GetMethod("ProcessCmdKey", BindingFlags.Instance Or BindingFlags.NonPublic)
-        method.Invoke(grid, New Object() {Message.Create(IntPtr.Zero, 256, IntPtr.Zero, IntPtr.Zero), Keys.Enter})
-        method.Invoke(grid, New Object() {Message.Create(IntPtr.Zero, 256, IntPtr.Zero, IntPtr.Zero), Keys.Tab})
+        Ui.ClickCell(grid, 1, 0)
+        Ui.Type("{ENTER}", "{TAB}")
         Assert.AreEqual(1, intPressed)
     End Sub
 End Class

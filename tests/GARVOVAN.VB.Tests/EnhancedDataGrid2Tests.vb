@@ -107,6 +107,8 @@ Public Class EnhancedDataGrid2Tests
         m_dv(0).EndEdit()
         m_dv(0).BeginEdit()
         m_grid.CurrentCell = New DataGridCell(0, 2)
+        ' Mono's grid sets the editor's text again after giving it the focus, so the focus is
+        ' raised here once the text is the formatted one.
         Column(2).TextBox.Text = "1,234.500"
         Ui.Raise(Column(2).TextBox, "OnGotFocus", EventArgs.Empty)
         Assert.AreEqual(1234.5.ToString("G"), Column(2).TextBox.Text)
@@ -120,26 +122,31 @@ Public Class EnhancedDataGrid2Tests
                                               dtUnits.Rows.Add("kg")
                                               col.DataSource = dtUnits
                                           End Sub
-        m_grid.CurrentCell = New DataGridCell(0, 5)
-        Ui.Pump()
-        CType(Column(5).TextBox.Controls(0), MyButton).PerformClick()
+        Ui.ClickCell(m_grid, 0, 5)
+        Ui.Click(Column(5).TextBox.Controls(0))
         Dim frmCombo As frmDataGridComboBox = Application.OpenForms.OfType(Of frmDataGridComboBox)().Single()
         Dim lstBox As ListBox = CType(Member(frmCombo, "lstBox"), ListBox)
-        lstBox.SelectedIndex = 1
-        Ui.Raise(lstBox, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+        Ui.Activate(frmCombo)
+        Ui.InLoop(Sub() lstBox.Focus())
+        Ui.Type("{DOWN}", "{ENTER}")
         Assert.AreEqual("kg", m_dv(0)("Unit"))
         Assert.IsFalse(frmCombo.Visible)
         frmCombo.Close()
 
-        m_grid.CurrentCell = New DataGridCell(1, 3)
-        Ui.Pump()
-        Column(3).TextBox.Text = "06-Mar-2024"
-        CType(Column(3).TextBox.Controls(0), MyButton).PerformClick()
+        Ui.Activate(m_frm)
+        Ui.ClickCell(m_grid, 1, 3)
+        Ui.Click(Column(3).TextBox.Controls(0))
         Dim frmDate As frmDataGridDatePicker = Application.OpenForms.OfType(Of frmDataGridDatePicker)().Single()
         Dim mCal As MonthCalendar = CType(Member(frmDate, "mCal"), MonthCalendar)
         Assert.AreEqual(New DateTime(2024, 3, 6), mCal.SelectionStart)
-        Ui.Raise(mCal, "OnDateSelected", New DateRangeEventArgs(New DateTime(2024, 4, 1), New DateTime(2024, 4, 1)))
-        Assert.AreEqual(New DateTime(2024, 4, 1), m_dv(1)("Due"))
+        ' A click on the 7th of March, found where the calendar's hit test names that date.
+        Dim ptDay As Point = (From y In Enumerable.Range(0, mCal.Height \ 4) From x In Enumerable.Range(0, mCal.Width \ 4)
+                              Let pt = New Point(x * 4, y * 4)
+                              Let hit = mCal.HitTest(pt)
+                              Where hit.HitArea = MonthCalendar.HitArea.Date AndAlso hit.Time = New DateTime(2024, 3, 7)
+                              Select pt).First()
+        Ui.Click(mCal, ptDay)
+        Assert.AreEqual(New DateTime(2024, 3, 7), m_dv(1)("Due"))
         frmDate.Close()
     End Sub
 End Class

@@ -43,6 +43,21 @@ Public Class EnhancedDataGridColumnTests
         Assert.AreEqual("Text", m_grid.ComboBox.DisplayMember)
     End Sub
 
+    ''' <summary>Right-clicks a column's header and, once its menu is open, presses the keys (X keysym names) in it.</summary>
+    Private Sub ColumnMenu(ByVal intColumn As Integer, ByVal ParamArray keys() As String)
+        Dim rect As Rectangle = m_grid.GetCellBounds(0, intColumn)
+        Dim tmr As New Timer With {.Interval = 300}
+        AddHandler tmr.Tick, Sub()
+                                 tmr.Stop()
+                                 For Each strKey As String In keys
+                                     Ui.Key(m_grid, strKey)
+                                 Next
+                             End Sub
+        tmr.Start()
+        Ui.Click(m_grid, New Point(rect.X + 20, rect.Y - 8), 3)
+        tmr.Dispose()
+    End Sub
+
     <Test> Public Sub ColumnStylesAreFormattedHiddenAndUnhidden()
         Dim dt As DataTable = MakeTable()
         dt.TableName = "Items"
@@ -70,23 +85,20 @@ Public Class EnhancedDataGridColumnTests
         Assert.AreEqual(2, CType(cols(4), DataGridComboBoxColumn).ColumnComboBox.Items.Count)
         Assert.AreEqual(Color.Gainsboro, m_grid.TableStyles(0).AlternatingBackColor)
 
-        Member(m_grid, "m_strColSelected", "Code")
-        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
+        ColumnMenu(0, "Down", "Return")
         Assert.AreEqual(0, cols(0).Width)
         Assert.AreEqual("", cols(0).HeaderText)
         Dim mnuUnhide As MenuItem = CType(Member(m_grid, "cmnMnuItmUnhide"), MenuItem)
         Assert.IsTrue(mnuUnhide.Enabled)
         Assert.AreEqual(New String() {"ALL", "-", "Code"}, mnuUnhide.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray())
-        mnuUnhide.MenuItems(2).PerformClick()
+        ColumnMenu(1, "Down", "Down", "Right", "Down", "Return")
         Assert.AreEqual(150, cols(0).Width)
         Assert.AreEqual("Code", cols(0).HeaderText)
         Assert.IsFalse(mnuUnhide.Enabled)
 
-        Member(m_grid, "m_strColSelected", "Price")
-        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
-        Member(m_grid, "m_strColSelected", "Sold")
-        CType(Member(m_grid, "cmnMnuItmHide"), MenuItem).PerformClick()
-        mnuUnhide.MenuItems(0).PerformClick()
+        ColumnMenu(1, "Down", "Return")
+        ColumnMenu(2, "Down", "Return")
+        ColumnMenu(0, "Down", "Down", "Right", "Return")
         Assert.AreEqual(150, cols(1).Width)
         Assert.AreEqual(75, cols(2).Width)
 
@@ -103,12 +115,8 @@ Public Class EnhancedDataGridColumnTests
         m_grid.ApplyColumnStyleSetting(New ArrayList From {
             m_grid.DataGridColumnStyle("Code", "Code", 100, IsReadOnly:=False),
             m_grid.DataGridColumnStyle("Paid", "Paid", 60, IsReadOnly:=False, FieldType:=EnhancedDataGrid.GridFieldType.grdBoolean)})
-        Member(m_grid, "m_bolOnFirstClick", False)
-        Ui.Pump()
-        m_grid.CurrentCell = New DataGridCell(1, 1)
         Dim rect As Rectangle = m_grid.GetCellBounds(1, 1)
-        Cursor.Position = m_grid.PointToScreen(New Point(rect.X + rect.Width \ 2, rect.Y + rect.Height \ 2))
-        Ui.Raise(m_grid, "OnClick", EventArgs.Empty)
+        Ui.Click(m_grid, New Point(rect.X + rect.Width \ 2, rect.Y + rect.Height \ 2))
         Assert.IsFalse(CBool(dt.Rows(1)("Paid")))
     End Sub
 

@@ -50,11 +50,11 @@ Public Module Ui
         InLoop(steps.ToArray())
     End Sub
 
-    ''' <summary>Clicks a point of ctl (its middle unless given) with the left button, through the X server as the mouse does.</summary>
-    Public Sub Click(ByVal ctl As Control, Optional ByVal pt As Point? = Nothing)
+    ''' <summary>Clicks a point of ctl (its middle unless given) with the left button (or button 3, the right), through the X server as the mouse does.</summary>
+    Public Sub Click(ByVal ctl As Control, Optional ByVal pt As Point? = Nothing, Optional ByVal intButton As Integer = 1)
         PointAt(ctl, pt)
-        XTestFakeButtonEvent(s_display, 1, True, IntPtr.Zero)
-        XTestFakeButtonEvent(s_display, 1, False, IntPtr.Zero)
+        XTestFakeButtonEvent(s_display, intButton, True, IntPtr.Zero)
+        XTestFakeButtonEvent(s_display, intButton, False, IntPtr.Zero)
         Settle()
     End Sub
 
