@@ -7,7 +7,7 @@ using System.Windows.Forms;
 
 namespace GARVOVAN.Tests
 {
-	/// <summary>Hosts controls on a shown form, raises their protected On* events and answers modal boxes.</summary>
+	/// <summary>Hosts controls on a shown form, types and clicks into them as a user does and answers modal boxes.</summary>
 	public static class Ui
 	{
 		public static Form Host(params Control[] controls)

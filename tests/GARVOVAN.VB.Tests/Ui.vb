@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-''' <summary>Hosts controls on a shown form, raises their protected On* events, reads private members and answers modal forms.</summary>
+''' <summary>Hosts controls on a shown form, types and clicks into them as a user does, reads private members and answers modal forms.</summary>
 Public Module Ui
     Public Function Host(ByVal ParamArray controls() As Control) As Form
         Dim frm As New Form With {.Width = 700, .Height = 500}
