@@ -42,13 +42,20 @@ namespace GARVOVAN.Tests
 			Assert.That(txt.get_DisableEdit(), Is.False);
 		}
 
-		[Test]
-		public void ComboBoxAutoFillsAndReportsTextNotFound()
+		/// <summary>Hosts an EnhancedComboBox listing Apple and Banana above txtNext.</summary>
+		EnhancedComboBox HostFruitCombo(TextBox txtNext)
 		{
 			EnhancedComboBox cbo = new EnhancedComboBox();
 			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
-			TextBox txtNext = new TextBox();
 			m_frm = Ui.Host(cbo, txtNext);
+			return cbo;
+		}
+
+		[Test]
+		public void ComboBoxAutoFillsAndReportsTextNotFound()
+		{
+			TextBox txtNext = new TextBox();
+			EnhancedComboBox cbo = HostFruitCombo(txtNext);
 			string strNotFound = null;
 			cbo.NotFounded += s => strNotFound = s;
 
@@ -78,10 +85,8 @@ namespace GARVOVAN.Tests
 		[Test]
 		public void ComboBoxKeepsFocusOnLeaveUntilTextIsAnItem()
 		{
-			EnhancedComboBox cbo = new EnhancedComboBox();
-			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
 			TextBox txtNext = new TextBox();
-			m_frm = Ui.Host(cbo, txtNext);
+			EnhancedComboBox cbo = HostFruitCombo(txtNext);
 
 			Ui.InLoop(() => cbo.Focus(), () => { });
 			Ui.Type("zz", "{TAB}");
@@ -97,9 +102,7 @@ namespace GARVOVAN.Tests
 		[Test]
 		public void ComboBoxDisableEditPutsBackTheIndexTakenOnFocus()
 		{
-			EnhancedComboBox cbo = new EnhancedComboBox();
-			cbo.Items.AddRange(new object[] { "Apple", "Banana" });
-			m_frm = Ui.Host(cbo, new TextBox());
+			EnhancedComboBox cbo = HostFruitCombo(new TextBox());
 			cbo.DisableEdit = true;
 			Assert.That(cbo.DropDownStyle, Is.EqualTo(ComboBoxStyle.Simple));
 			cbo.SelectedIndex = 0;

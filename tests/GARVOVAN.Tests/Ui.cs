@@ -34,11 +34,10 @@ namespace GARVOVAN.Tests
 		[DllImport("libX11")] static extern int XKeysymToKeycode(IntPtr display, IntPtr keysym);
 		[DllImport("libX11")] static extern IntPtr XStringToKeysym(string name);
 
-		/// <summary>Presses and releases a key, by X keysym name, through the X server as the keyboard does.</summary>
+		/// <summary>Presses and releases a key, by X keysym name, through the X server as the keyboard does; the pointer rests on ctl, whose window takes the key.</summary>
 		public static void Key(Control ctl, string strKeysym)
 		{
-			Point pt = ctl.PointToScreen(new Point(ctl.Width / 2, ctl.Height / 2));
-			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
+			PointAt(ctl, null);
 			int keycode = XKeysymToKeycode(s_display, XStringToKeysym(strKeysym));
 			// The key is handled inside a real message loop, which runs the command-key processing.
 			InLoop(() =>
@@ -82,12 +81,18 @@ namespace GARVOVAN.Tests
 		/// <summary>Clicks a point of a control (its middle unless given) with the left button through the X server, as the mouse does.</summary>
 		public static void Click(Control ctl, Point? ptAt = null)
 		{
-			Point pt = ctl.PointToScreen(ptAt ?? new Point(ctl.Width / 2, ctl.Height / 2));
-			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
+			PointAt(ctl, ptAt);
 			XTestFakeButtonEvent(s_display, 1, true, IntPtr.Zero);
 			XTestFakeButtonEvent(s_display, 1, false, IntPtr.Zero);
 			XFlush(s_display);
 			for (int i = 0; i < 10; i++) { System.Threading.Thread.Sleep(20); Application.DoEvents(); }
+		}
+
+		/// <summary>Moves the pointer to a point of ctl, its middle unless given.</summary>
+		static void PointAt(Control ctl, Point? ptAt)
+		{
+			Point pt = ctl.PointToScreen(ptAt ?? new Point(ctl.Width / 2, ctl.Height / 2));
+			XTestFakeMotionEvent(s_display, -1, pt.X, pt.Y, IntPtr.Zero);
 		}
 
 		public static T Raise<T>(Control ctl, string strMethod, T e) where T : EventArgs
