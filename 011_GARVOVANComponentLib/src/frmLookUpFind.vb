@@ -51,7 +51,9 @@ Public Class frmLookUpFind
     Private Sub bindDataToGrid()
         ' Builds a filter like [Name] like '%ab%' from the chosen column and the trimmed text. The
         ' brackets allow column names with spaces, and doubling quotes turns O'Brien into
-        ' 'O''Brien'. Empty text gives '%%'.
+        ' 'O''Brien'. Empty text gives '%%'. The grid is unbound while the filter changes, so it
+        ' rebuilds its rows even when they come back to an empty view.
+        dtgSearchBy.DataSource = Nothing
         P_dTableLookUp.DefaultView.RowFilter = "[" & cmbSearchBy.SelectedItem.ToString & "] like '%" & txtSearchBy.Text.Trim.Replace("'", "''") & "%'"
         dtgSearchBy.DataSource = P_dTableLookUp.DefaultView
         txtSearchBy.Select()

@@ -48,6 +48,20 @@ Public Class LookUpAndLabelTests
         Assert.AreEqual("Bob O'Neil", txtName.Text)
     End Sub
 
+    <Test> Public Sub LookUpShowsAndPicksRowsFoundAfterASearchThatFoundNothing()
+        Dim txtCode As New TextBox(), txtName As New TextBox()
+        WithFindDialog(txtCode, txtName, Sub(btn, dt, frmFind)
+                                             Dim dtg As DataGrid = CType(frmFind.Controls("dtgSearchBy"), DataGrid)
+                                             Ui.Type("zzz", "{ENTER}", "+{TAB}", "{DOWN}", "{BACKSPACE 3}neil")
+                                             Ui.Click(frmFind.Controls("btnFind"))
+                                             Assert.AreEqual(2, dtg.VisibleRowCount)
+                                             Ui.ClickCell(dtg, 1, 0)
+                                             Ui.Click(frmFind.Controls("btnSelect"))
+                                         End Sub)
+        Assert.AreEqual("C3", txtCode.Text)
+        Assert.AreEqual("Bob O'Neil", txtName.Text)
+    End Sub
+
     <Test> Public Sub LookUpSelectAfterASearchThatFoundNothingKeepsTheBoxes()
         Dim txtCode As New TextBox With {.Text = "C1"}, txtName As New TextBox With {.Text = "Ann Smith"}
         Dim btnLookUp As LookUpTableButton = Nothing
