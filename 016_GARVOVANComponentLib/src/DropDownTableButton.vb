@@ -155,6 +155,7 @@ Public Class DropDownTableButton
         End Get
         Set(ByVal value As Object)
             If Me.m_Type = enumDropDownType.GridView Then
+                Me.m_objfrmDataGrid.UnSelectBeforeBinding()
                 Me.m_objfrmDataGrid.dg.DataSource = value
             Else
                 ' The tree view accepts only a DataTable or Nothing; any other object fails the

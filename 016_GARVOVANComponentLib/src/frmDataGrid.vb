@@ -89,6 +89,13 @@ Public Class frmDataGrid
         End If
         RaisingOnSelectedEvent = dt.Cancel
     End Function
+    ''' <summary>
+    ''' Unselects the current row before another table is bound, since the grid keeps its selected
+    ''' rows across tables. UnSelect needs the row to be in the table still bound.
+    ''' </summary>
+    Friend Sub UnSelectBeforeBinding()
+        If dg.CurrentRowIndex > -1 AndAlso dg.CurrentRowIndex < CType(dg.DataSource, DataTable).DefaultView.Count Then dg.UnSelect(dg.CurrentRowIndex)
+    End Sub
     Private Sub p_RefreshColumnStyle()
         Dim i As Integer
         Dim strSplitSize() As String
@@ -179,6 +186,13 @@ Public Class frmDataGrid
         Next
         ts.RowHeadersVisible = False
         ts.AlternatingBackColor = Color.Gainsboro
+        ' The old styles' cell boxes are hidden first; one left showing would take clicks meant
+        ' for the grid.
+        For Each tsOld As DataGridTableStyle In dg.TableStyles
+            For Each dtcOld As DataGridColumnStyle In tsOld.GridColumnStyles
+                If TypeOf dtcOld Is DataGridTextBoxColumn Then CType(dtcOld, DataGridTextBoxColumn).TextBox.Hide()
+            Next
+        Next
         dg.TableStyles.Clear()
         dg.TableStyles.Add(ts)
         dg.BackgroundColor = Color.White
@@ -197,12 +211,25 @@ Public Class frmDataGrid
             p_FillTextBox(dg.CurrentRowIndex)
         End If
     End Sub
+    ''' <summary>
+    ''' Clears the view's filter while the grid is unbound, so the grid rebuilds its rows even when
+    ''' they come back to an empty view. Binding again skips dg_DataSourceChanged, which would
+    ''' rebuild the styles and the filter combo.
+    ''' </summary>
+    Private Sub p_ClearRowFilter(ByVal dTable As DataTable)
+        RemoveHandler dg.DataSourceChanged, AddressOf dg_DataSourceChanged
+        dg.DataSource = Nothing
+        dTable.DefaultView.RowFilter = String.Empty
+        dg.DataSource = dTable
+        AddHandler dg.DataSourceChanged, AddressOf dg_DataSourceChanged
+    End Sub
     Private Sub p_FilterDataGridView(ByVal dTable As DataTable)
         Dim strColumnName As String
         strColumnName = dg.TableStyles(0).GridColumnStyles(m_intReturnColumnIndex).MappingName
         Dim strText As String
         Dim bolSearch As Boolean
         Dim intIndex As Integer
+        p_ClearRowFilter(dTable)
         If m_RelatedControl Is Nothing Then
             If Not ddtb.RelatedControl.Text.Trim = String.Empty Then
                 strText = p_GetValidKeyWord(ddtb.RelatedControl.Text.Trim)
@@ -523,6 +550,7 @@ Public Class frmDataGrid
                         Dim dtb As New DataTable
 
                         adp.Fill(dtb)
+                        UnSelectBeforeBinding()
                         dg.DataSource = dtb
                     End If
                 End If
@@ -696,6 +724,7 @@ Public Class frmDataGrid
 
                 lblSearching.Text = "Searching data... Please Wait..."
                 adapter.Fill(dtb)
+                UnSelectBeforeBinding()
                 ' A new table rebuilds the column styles and filter combo through
                 ' DataSourceChanged, which resets the chosen filter column and, for text or number
                 ' columns, clears the value box.
@@ -705,7 +734,7 @@ Public Class frmDataGrid
                 ' In memory mode the loaded table's view is filtered, with the column name
                 ' bracketed for the filter expression.
                 strFilter = p_GenerateFilter("[" + strColumnSelectedValue + "]", bolIsString)
-                dt.DefaultView.RowFilter = String.Empty
+                p_ClearRowFilter(dt)
                 dt.DefaultView.RowFilter = strFilter
                 ' After a text filter focus goes back to the value box so typing can go on.
                 If bolIsString Then

@@ -13,6 +13,7 @@ Public Class DropDownTableButtonTests
     Private m_ddtb As DropDownTableButton
     Private m_dt As DataTable
     Private m_lstEvents As List(Of String)
+    Private m_bolSourceOnClick As Boolean
 
     <SetUp> Public Sub SetUp()
         m_dt = New DataTable("Items")
@@ -27,11 +28,12 @@ Public Class DropDownTableButtonTests
         m_ddtb = New DropDownTableButton With {.Location = New Point(120, 10)}
         m_frm = Ui.Host(m_txt, m_ddtb)
         m_lstEvents = New List(Of String)
+        m_bolSourceOnClick = True
         m_ddtb.Maximized = False
         m_ddtb.RelatedControl = m_txt
         AddHandler m_ddtb.BeforeClick, Sub(s, e)
                                            m_lstEvents.Add("BeforeClick")
-                                           If s.Type = DropDownTableButton.enumDropDownType.GridView Then s.DataSource = m_dt
+                                           If s.Type = DropDownTableButton.enumDropDownType.GridView And m_bolSourceOnClick Then s.DataSource = m_dt
                                        End Sub
         AddHandler m_ddtb.ClickOnEmpty, Sub(s) m_lstEvents.Add("ClickOnEmpty")
     End Sub
@@ -152,6 +154,29 @@ Public Class DropDownTableButtonTests
         Assert.AreEqual(New Object() {"B2", "A3"}, lstPicked.ToArray())
     End Sub
 
+    <Test> Public Sub RowsFoundAfterASearchThatFoundNothingCanBePicked(<Values(True, False)> ByVal bolSourceOnClick As Boolean)
+        m_bolSourceOnClick = bolSourceOnClick
+        m_ddtb.DataSource = m_dt
+        ClickButton()
+        Ui.Click(PopupControl(Of CheckBox)("chkIncrement"))
+        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+        Ui.Type("zz", "{BACKSPACE 2}", "ap")
+        Assert.AreEqual(2, Grid.VisibleRowCount)
+        Ui.ClickCell(Grid, 1, 1)
+        Ui.Type("{ENTER}")
+        Assert.AreEqual("A3", m_txt.Text)
+
+        ' Closed while nothing matches, then opened again.
+        ClickButton()
+        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+        Ui.Type("zz")
+        ClickButton()
+        ClickButton()
+        Ui.ClickCell(Grid, 1, 1)
+        Ui.Type("{ENTER}")
+        Assert.AreEqual("B2", m_txt.Text)
+    End Sub
+
     <Test> Public Sub KeyboardChoiceReturnsTheRowTheUserIsOn()
         m_ddtb.ColumnName = "ID,Description,Price"
         m_ddtb.ColumnSize = "60,150,80"
@@ -184,12 +209,32 @@ Public Class DropDownTableButtonTests
         Ui.Click(PopupControl(Of TextBox)("txtFilter"))
         Ui.Type("ap", "{ENTER}")
         Assert.AreEqual(2, CType(m_ddtb.DataSource, DataTable).Rows.Count)
-        ClickButton()
+        ' A double click picks the row.
+        Ui.ClickCell(Grid, 1, 1)
+        Ui.ClickCell(Grid, 1, 1)
+        Assert.AreEqual("A3", m_txt.Text)
 
+        ' Tables of one row, loaded after the second row was picked or chosen, take clicks.
+        Dim lstThrown As New List(Of Exception)
+        Dim handler As Threading.ThreadExceptionEventHandler = Sub(s, e) lstThrown.Add(e.Exception)
+        AddHandler Application.ThreadException, handler
         m_txt.Text = "B2"
         ClickButton()
         Assert.AreEqual(1, CType(m_ddtb.DataSource, DataTable).Rows.Count)
         StringAssert.EndsWith("WHERE ID = @RelatedValue", m_ddtb.DataObject.CommandText)
+        Ui.ClickCell(Grid, 0, 1)
+        Ui.Type("{ENTER}")
+        Assert.AreEqual("B2", m_txt.Text)
+
+        ClickButton()
+        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+        Ui.Type("ap", "{ENTER}")
+        Ui.ClickCell(Grid, 1, 1)
+        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+        Ui.Type("apr", "{ENTER}")
+        Ui.ClickCell(Grid, 0, 1)
+        RemoveHandler Application.ThreadException, handler
+        Assert.IsEmpty(lstThrown)
         cn.Close()
     End Sub
 
