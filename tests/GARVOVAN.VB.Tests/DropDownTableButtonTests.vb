@@ -218,22 +218,25 @@ Public Class DropDownTableButtonTests
         Dim lstThrown As New List(Of Exception)
         Dim handler As Threading.ThreadExceptionEventHandler = Sub(s, e) lstThrown.Add(e.Exception)
         AddHandler Application.ThreadException, handler
-        m_txt.Text = "B2"
-        ClickButton()
-        Assert.AreEqual(1, CType(m_ddtb.DataSource, DataTable).Rows.Count)
-        StringAssert.EndsWith("WHERE ID = @RelatedValue", m_ddtb.DataObject.CommandText)
-        Ui.ClickCell(Grid, 0, 1)
-        Ui.Type("{ENTER}")
-        Assert.AreEqual("B2", m_txt.Text)
+        Try
+            m_txt.Text = "B2"
+            ClickButton()
+            Assert.AreEqual(1, CType(m_ddtb.DataSource, DataTable).Rows.Count)
+            StringAssert.EndsWith("WHERE ID = @RelatedValue", m_ddtb.DataObject.CommandText)
+            Ui.ClickCell(Grid, 0, 1)
+            Ui.Type("{ENTER}")
+            Assert.AreEqual("B2", m_txt.Text)
 
-        ClickButton()
-        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
-        Ui.Type("ap", "{ENTER}")
-        Ui.ClickCell(Grid, 1, 1)
-        Ui.Click(PopupControl(Of TextBox)("txtFilter"))
-        Ui.Type("apr", "{ENTER}")
-        Ui.ClickCell(Grid, 0, 1)
-        RemoveHandler Application.ThreadException, handler
+            ClickButton()
+            Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+            Ui.Type("ap", "{ENTER}")
+            Ui.ClickCell(Grid, 1, 1)
+            Ui.Click(PopupControl(Of TextBox)("txtFilter"))
+            Ui.Type("apr", "{ENTER}")
+            Ui.ClickCell(Grid, 0, 1)
+        Finally
+            RemoveHandler Application.ThreadException, handler
+        End Try
         Assert.IsEmpty(lstThrown)
         cn.Close()
     End Sub
