@@ -351,6 +351,11 @@ Public Class EnhancedDataGrid2
 
             'Now Add the table style
             '==========================================================
+            ' The default style's cell box is hidden first; one left showing would take clicks
+            ' and keys meant for the first cell.
+            For Each ctl As Control In Controls
+                If TypeOf ctl Is DataGridTextBox Then ctl.Hide()
+            Next
             TableStyles.Add(objTableStyle)
         Catch ex As Exception
             Throw ex

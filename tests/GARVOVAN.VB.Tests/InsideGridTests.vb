@@ -74,7 +74,7 @@ Public Class InsideGridTests
         AddHandler colGroup.OnSelectTree, Sub(col, e) lstEvents.Add("OnSelectTree " & e.Data.strID)
 
         Ui.ClickCell(grid, 0, 1)
-        Ui.Type("+{TAB}")
+        Ui.ClickCell(grid, 0, 0)
         Dim btnItem As MyButton = CType(colItem.TextBox.Controls(0), MyButton)
         Ui.Click(btnItem)
         Dim frmGrid As frmDataGrid = Application.OpenForms.OfType(Of frmDataGrid)().Single()
