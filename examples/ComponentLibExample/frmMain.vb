@@ -43,13 +43,13 @@ Public Class frmMain
         m_intTop(0) += 30
         Dim txtNumber = Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.Number, .ToolTipText = "A number"}, "Number")
         txtNumber.Text = "1234.5"
-        Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.ID}, "ID")
+        Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.ID}, "ID", 90)
         Place(New EnhancedMaskedTextBox With {.Mask = "000-0000"}, "Masked")
         Dim cboUnit = Place(New EnhancedComboBox(), "Combo")
         cboUnit.Items.AddRange(New Object() {"Box", "Kilogram", "Piece"})
         Place(New EnhancedCheckBox With {.Text = "Active"}, "Check box")
         Place(New EnhancedDateTimePicker(), "Date")
-        Controls.Add(New EnhancedLabel With {.Type = EnhancedLabel.enumLabelType.FieldValidator, .Text = "* required", .Left = 280, .Top = 70, .AutoSize = True})
+        Controls.Add(New EnhancedLabel With {.Type = EnhancedLabel.enumLabelType.FieldValidator, .Text = "* required", .Left = 220, .Top = 70, .AutoSize = True})
 
         Dim txtProduct = Place(New EnhancedTextBox With {.Type = EnhancedTextBox.enumTextType.ID}, "Product (grid)")
         Dim ddtbGrid As New DropDownTableButton With {.Left = 280, .Top = txtProduct.Top, .Maximized = False, .ColumnName = "ID,Description,Price", .ColumnSize = "80,150,80"}
@@ -92,7 +92,7 @@ Public Class frmMain
         For Each item In {New With {.Text = "Notification", .Act = CType(Sub() Notification.DataSaved(), Action)},
                           New With {.Text = "Confirmation", .Act = CType(Sub() Confirmation.Delete(), Action)},
                           New With {.Text = "Exception", .Act = CType(AddressOf p_ShowException, Action)}}
-            Dim btn As New Button With {.Text = item.Text, .Left = 10 + 105 * Controls.OfType(Of Button).Count(), .Top = m_intTop(0), .Width = 100}
+            Dim btn As New Button With {.Text = item.Text, .Left = 10 + 105 * Controls.OfType(Of Button).Count(Function(b) b.GetType() Is GetType(Button)), .Top = m_intTop(0), .Width = 100}
             Dim act As Action = item.Act
             AddHandler btn.Click, Sub() act()
             Controls.Add(btn)
