@@ -351,15 +351,19 @@ Public Class EnhancedDataGrid2
 
             'Now Add the table style
             '==========================================================
-            ' The default style's cell box is hidden first; one left showing would take clicks
-            ' and keys meant for the first cell.
-            For Each ctl As Control In Controls
-                If TypeOf ctl Is DataGridTextBox Then ctl.Hide()
-            Next
+            HideCellBoxes(Me)
             TableStyles.Add(objTableStyle)
         Catch ex As Exception
             Throw ex
         End Try
+    End Sub
+
+    ''' <summary>Hides a grid's cell boxes before its table styles are replaced; one left showing
+    ''' would take the clicks and keys meant for the cell under it.</summary>
+    Friend Shared Sub HideCellBoxes(ByVal grid As DataGrid)
+        For Each ctl As Control In grid.Controls
+            If TypeOf ctl Is DataGridTextBox Then ctl.Hide()
+        Next
     End Sub
 
     Public Property DisableEdit() As Boolean Implements IComponentLib.DisableEdit

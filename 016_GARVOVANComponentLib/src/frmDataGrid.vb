@@ -186,13 +186,7 @@ Public Class frmDataGrid
         Next
         ts.RowHeadersVisible = False
         ts.AlternatingBackColor = Color.Gainsboro
-        ' The old styles' cell boxes are hidden first; one left showing would take clicks meant
-        ' for the grid.
-        For Each tsOld As DataGridTableStyle In dg.TableStyles
-            For Each dtcOld As DataGridColumnStyle In tsOld.GridColumnStyles
-                If TypeOf dtcOld Is DataGridTextBoxColumn Then CType(dtcOld, DataGridTextBoxColumn).TextBox.Hide()
-            Next
-        Next
+        EnhancedDataGrid2.HideCellBoxes(dg)
         dg.TableStyles.Clear()
         dg.TableStyles.Add(ts)
         dg.BackgroundColor = Color.White
