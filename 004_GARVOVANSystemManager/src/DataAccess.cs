@@ -221,12 +221,12 @@ namespace GARVOVAN.SystemManager
 		}
 
 		/// <summary>
-		/// Unlike insert and delete, this leaves the parameter list in place and attaches no
-		/// values.
+		/// Unlike insert, delete and the select by key, this leaves the parameter list in place and
+		/// attaches no values.
 		/// </summary>
 		public SqlCommand SelectCommandText(string strTableName)
 		{
-			SqlCommand cmd = new SqlCommand();
+			SqlCommand cmd = p_GetCommand(CommandType.Text, null);
 
 			try
 			{
@@ -240,7 +240,7 @@ namespace GARVOVAN.SystemManager
 
 		public SqlCommand InsertCommandText(string strTableName)
 		{
-			SqlCommand cmd = new SqlCommand();
+			SqlCommand cmd = p_GetCommand(CommandType.Text, null);
 
 			try
 			{
@@ -259,7 +259,7 @@ namespace GARVOVAN.SystemManager
 
 		public SqlCommand DeleteCommandText(string strTableName)
 		{
-			SqlCommand cmd = new SqlCommand();
+			SqlCommand cmd = p_GetCommand(CommandType.Text, null);
 
 			try
 			{
@@ -280,14 +280,20 @@ namespace GARVOVAN.SystemManager
 
 		public SqlCommand SelectCommandTextByPrimaryKeyID(string strTableName)
 		{
-			SqlCommand cmd = new SqlCommand();
+			SqlCommand cmd = p_GetCommand(CommandType.Text, null);
 
 			try
 			{
 				cmd.CommandText = p_GenerateSelectCommandString(strTableName, true);
+				foreach (Parameter ParameterItem in m_ParameterList)
+				{
+					if (ParameterItem.isKey)
+						cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
+				}
 				cmd.Connection= m_sqlConnection;
 			}
 			catch (Exception ex) { throw ex; }
+			finally { m_ParameterList.Clear(); }
 
 			return cmd;
 		}
@@ -524,6 +530,10 @@ namespace GARVOVAN.SystemManager
 
 		private void p_CloseTransaction()
 		{
+			// The live transaction is rolled back and released first, so it is not left open on the
+			// connection. If that fails too, the state stays as it was for a later Rollback.
+			if (m_sqlTransaction != null)
+				m_sqlTransaction.Dispose();
 			m_sqlTransaction = null;
 			m_intTransactionLevel =0;
 		}

@@ -11,7 +11,7 @@ Public Class WinFunction
         ' Column ordinal j is the field's index, and J_ fields still take an index, so columns
         ' must match field positions and not just the mapped fields. Fields past the reader's last
         ' column stay unchanged.
-        If j = SqlCeReader.FieldCount Then Exit For
+        If j >= SqlCeReader.FieldCount Then Exit For
         Select Case True
           Case p.FieldType Is GetType(System.String)
             If SqlCeReader.IsDBNull(j) Then
@@ -81,7 +81,7 @@ Public Class WinFunction
       If p.Name.StartsWith("J_") = False Then
         ' Same position rule as the SqlCe overload: column j fills field j, J_ fields use up an
         ' index, and extra fields are left alone.
-        If j = sqlReader.FieldCount Then Exit For
+        If j >= sqlReader.FieldCount Then Exit For
         Select Case True
           Case p.FieldType Is GetType(System.String)
             If sqlReader.IsDBNull(j) Then
@@ -142,7 +142,7 @@ Public Class WinFunction
 
     For i As Integer = 0 To (objProps.Length - 1)
       Dim p As System.Reflection.FieldInfo = CType(objProps(i), System.Reflection.FieldInfo)
-      If p.FieldType Is GetType(System.Collections.ArrayList) Then
+      If p.FieldType IsNot GetType(System.Collections.ArrayList) Then
         If p.FieldType Is GetType(System.String) OrElse
            p.FieldType Is GetType(System.Int32) OrElse
            p.FieldType Is GetType(System.Single) OrElse
@@ -153,7 +153,7 @@ Public Class WinFunction
            p.FieldType Is GetType(System.Byte()) OrElse
            p.FieldType Is GetType(System.Double()) Then
           If p.Name.StartsWith("J_") = False Then
-            If i > 0 Then strFieldList += ", "
+            If strFieldList <> String.Empty Then strFieldList += ", "
             strFieldList += p.Name
           End If
         End If

@@ -93,6 +93,21 @@ namespace GARVOVAN.Tests
 		}
 
 		[Test]
+		public void FailedCommitLeavesNoTransactionPendingOnTheConnection()
+		{
+			m_da.BeginTransaction();
+			m_da.GetCommandText("INSERT INTO " + m_strTable + " (ID, Name) VALUES (1, 'a')").ExecuteNonQuery();
+			SqlDataReader rd = m_da.GetCommandText("SELECT * FROM " + m_strTable).ExecuteReader();
+			Assert.Throws<InvalidOperationException>(() => m_da.Commit());
+			rd.Close();
+			m_da.Rollback();
+			m_da.BeginTransaction();
+			m_da.GetCommandText("INSERT INTO " + m_strTable + " (ID, Name) VALUES (2, 'b')").ExecuteNonQuery();
+			m_da.Commit();
+			Assert.That(m_da.GetCommandText("SELECT ID FROM " + m_strTable).ExecuteScalar(), Is.EqualTo(2));
+		}
+
+		[Test]
 		public void BeginRollsBackAServerTransactionTheClientDidNotStart()
 		{
 			m_da.GetCommandText("BEGIN TRANSACTION").ExecuteNonQuery();
@@ -134,6 +149,7 @@ namespace GARVOVAN.Tests
 		[Test]
 		public void GeneratesInsertDeleteAndSelectFromParameters()
 		{
+			m_da.CloseConnection();
 			m_da.AddParameter("@ID", 7, true);
 			m_da.AddParameter("@Name", "Seven");
 			m_da.AddParameter("@Amount", 12.5m);
@@ -143,16 +159,22 @@ namespace GARVOVAN.Tests
 
 			Assert.That(m_da.SelectCommandText(m_strTable).CommandText, Is.EqualTo("SELECT ID, Name, Amount FROM " + m_strTable));
 
+			m_da.BeginTransaction();
 			m_da.AddParameter("@ID", 7, true);
 			m_da.AddParameter("@Name", "Seven");
 			SqlCommand cmdByKey = m_da.SelectCommandTextByPrimaryKeyID(m_strTable);
 			Assert.That(cmdByKey.CommandText, Is.EqualTo("SELECT ID, Name FROM " + m_strTable + " WHERE ID = @ID"));
-			Assert.That(cmdByKey.Parameters.Count, Is.EqualTo(0));
+			Assert.That(cmdByKey.ExecuteScalar(), Is.EqualTo(7));
+			Assert.That(m_da.SelectCommandText(m_strTable).CommandText, Is.EqualTo("SELECT ID, Name, Amount FROM " + m_strTable));
+
+			m_da.AddParameter("@ID", 7, true);
+			m_da.AddParameter("@Name", "Seven");
 			Assert.That(m_da.SelectCommandText(m_strTable).CommandText, Is.EqualTo("SELECT ID, Name FROM " + m_strTable));
 			SqlCommand cmdDelete = m_da.DeleteCommandText(m_strTable);
 			Assert.That(cmdDelete.CommandText, Is.EqualTo("DELETE FROM " + m_strTable + " WHERE ID = @ID"));
 			Assert.That(cmdDelete.Parameters.Count, Is.EqualTo(1));
 			Assert.That(cmdDelete.ExecuteNonQuery(), Is.EqualTo(1));
+			m_da.Commit();
 			Assert.That(CountFromOtherConnection(), Is.EqualTo(0));
 		}
 

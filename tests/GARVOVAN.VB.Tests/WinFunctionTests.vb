@@ -18,6 +18,13 @@ Public Class WinFunctionTests
         Public Extra As String = "keep"
     End Class
 
+    ''' <summary>For a one-column reader: J_Skip stands at the column count, Extra lies past it.</summary>
+    Public Class NameOnly
+        Public Name As String
+        Public J_Skip As String
+        Public Extra As String = "keep"
+    End Class
+
     Private Const CREATE_TABLE As String = "CREATE TABLE Item (Name nvarchar(20), Qty int, Skip nvarchar(5), Small tinyint, Ratio real, Total float, Active bit, Amount numeric(18,2), Created datetime, Other bigint)"
     Private Const INSERT_ROWS As String = "INSERT INTO Item VALUES ('Bolt', 7, 'x', 3, 1.5, 2.25, 1, 9.75, '2024-05-06 07:08:09', 5); INSERT INTO Item VALUES (NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL)"
 
@@ -56,6 +63,16 @@ Public Class WinFunctionTests
         AssertRows(rowFull, rowNull)
     End Sub
 
+    ''' <summary>A J_ field at the reader's column count does not let a later field read past the last column.</summary>
+    Private Shared Sub ReadNameOnly(ByVal rd As Object)
+        Dim row As New NameOnly
+        rd.Read()
+        Call New WinFunction().p_SetDataFromSqlCeReader(row, rd)
+        rd.Close()
+        Assert.AreEqual("Bolt", row.Name)
+        Assert.AreEqual("keep", row.Extra)
+    End Sub
+
     <Test> Public Sub FillsFieldsFromSqlCeReaderByPosition()
         Dim strFile As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".sdf")
         Dim cn As New SqlCeConnection("Data Source=" & strFile)
@@ -64,6 +81,7 @@ Public Class WinFunctionTests
             Call New SqlCeCommand(strSql, cn).ExecuteNonQuery()
         Next
         ReadRows(New SqlCeCommand("SELECT * FROM Item", cn).ExecuteReader())
+        ReadNameOnly(New SqlCeCommand("SELECT Name FROM Item", cn).ExecuteReader())
         cn.Close()
     End Sub
 
@@ -73,6 +91,7 @@ Public Class WinFunctionTests
             cn.Open()
             Call New SqlCommand(CREATE_TABLE & "; " & INSERT_ROWS, cn).ExecuteNonQuery()
             ReadRows(New SqlCommand("SELECT * FROM Item", cn).ExecuteReader())
+            ReadNameOnly(New SqlCommand("SELECT Name FROM Item", cn).ExecuteReader())
         End Using
     End Sub
 
