@@ -610,11 +610,13 @@ internal sealed class NativeCrypto
       uint encodedLength = 0;
       // This is a size query with a null output buffer. encodedLength receives the number of bytes
       // the encoded signing time needs.
-      bool encoded = CryptEncodeObject(Pkcs7AsnEncoding | Pkcs7AsnEncoding, oidPtr, fileTimePtr, System.IntPtr.Zero, ref encodedLength);
+      bool encoded = CryptEncodeObject(Pkcs7AsnEncoding | X509AsnEncoding, oidPtr, fileTimePtr, System.IntPtr.Zero, ref encodedLength);
       if (!encoded)
       {
         int encodeError = GetLastError();
         System.Runtime.InteropServices.Marshal.FreeHGlobal(fileTimePtr);
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(certArray);
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(oidPtr);
         throw new System.ComponentModel.Win32Exception(encodeError);
       }
 
