@@ -37,7 +37,8 @@ Public Class DataGridHyperlinkColumn
       ByVal e As System.Windows.Forms.KeyPressEventArgs)
 
         ' The flag lets Commit and LeaveComboBox write the link text back; without it typed text
-        ' is discarded.
+        ' is discarded. A read-only cell takes no keys.
+        If TextBox.ReadOnly Then Return
         m_bolIsEditing = True
         SetColumnText(e)
         MyBase.ColumnStartedEditing(CType(sender, Control))
@@ -45,7 +46,7 @@ Public Class DataGridHyperlinkColumn
     End Sub
     Private Sub ComboDoubleClick(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            System.Diagnostics.Process.Start("http:\\" & ColumnHlink.Text)
+            System.Diagnostics.Process.Start("http://" & ColumnHlink.Text)
         Catch ex As Exception
             MessageBox.Show("The Link is Not Recognize", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -59,7 +60,7 @@ Public Class DataGridHyperlinkColumn
             Me.Invalidate()
         End If
         ColumnHlink.Hide()
-        AddHandler DataGridTableStyle.DataGrid.Scroll, AddressOf HandleScroll
+        RemoveHandler DataGridTableStyle.DataGrid.Scroll, AddressOf HandleScroll
     End Sub
     Protected Overrides Sub Edit(ByVal source As CurrencyManager, _
         ByVal rowNum As Integer, ByVal bounds As Rectangle, _
@@ -67,13 +68,12 @@ Public Class DataGridHyperlinkColumn
         ByVal cellIsVisible As Boolean)
 
 
-        ' False is passed for readOnly, so the cell is opened for editing even when the grid asks
-        ' for read-only.
-        MyBase.Edit(source, rowNum, bounds, False, instantText, _
+        ' The link is shown for a read-only cell too, but then it takes no keys.
+        MyBase.Edit(source, rowNum, bounds, [readOnly], instantText, _
             cellIsVisible)
         m_intRowNum = rowNum
         _source = source
-        TextBox.ReadOnly = False
+        TextBox.ReadOnly = [readOnly]
         ColumnHlink.Parent = TextBox.Parent
         ColumnHlink.Location = TextBox.Location
         ColumnHlink.Size = New Size(TextBox.Size.Width, ColumnHlink.Size.Height)
@@ -91,6 +91,7 @@ Public Class DataGridHyperlinkColumn
         If m_bolIsEditing Then
             m_bolIsEditing = False
             SetColumnValueAtRow(dataSource, rowNum, ColumnHlink.Text)
+            _str = ""
         End If
         ' Always True, so the grid never treats a commit as failed.
         Return True

@@ -63,6 +63,13 @@ Public Class ColumnEditorTests
         Dim cols = ApplyStyles(m_grid.DataGridColumnStyle("Code", "Code", 80),
                                m_grid.DataGridColumnStyle("Link", "Link", 120, FieldType:=EnhancedDataGrid.GridFieldType.grdHyperlink))
         Dim colLink As DataGridHyperlinkColumn = CType(cols(1), DataGridHyperlinkColumn)
+        ' The grid is read-only until AllowDelete is on: the link takes no keys.
+        Ui.ClickCell(m_grid, 2, 1)
+        Ui.Type("q")
+        Ui.ClickCell(m_grid, 2, 0)
+        Assert.AreEqual("www.c.org", m_dt.Rows(2)("Link"))
+        m_grid.ReadOnly = False
+
         Ui.ClickCell(m_grid, 0, 1)
         Assert.AreEqual("www.a.org", colLink.ColumnHlink.Text)
         Ui.Click(colLink.ColumnHlink)
