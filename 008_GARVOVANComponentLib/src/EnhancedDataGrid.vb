@@ -54,6 +54,7 @@ Public Class EnhancedDataGrid
     Private m_dts As DataTableCollection = New DataTableCollection
     Private m_hitTestGrid As HitTestInfo
     Private m_objCM As CurrencyManager
+    Private m_dvSource As DataView
     ''' <summary>
     ''' Decimal columns use two places unless NumberOfDecimalPlaces is set.
     ''' </summary>
@@ -319,8 +320,8 @@ Public Class EnhancedDataGrid
                 intRowIndex = 0
             End If
             'Check if need to go to last row
-            If intRowIndex > intCount Then
-                intRowIndex = intCount
+            If intRowIndex > intCount - 1 Then
+                intRowIndex = intCount - 1
             End If
             'Try to move to specified row
             UnSelect(CurrentCell.RowNumber)
@@ -389,7 +390,7 @@ Public Class EnhancedDataGrid
         Dim dvFilterRows As New DataView(DataTables.Item(DataTableIndex))
         If TypeOf DisplayMember Is String Then
             Dim strKey = DataTables.Item(DataTableIndex).Columns.Item(1).ColumnName
-            dvFilterRows.RowFilter = DataTables.Item(DataTableIndex).Columns.Item(1).ColumnName & " = '" & DisplayMember & "'"
+            dvFilterRows.RowFilter = DataTables.Item(DataTableIndex).Columns.Item(1).ColumnName & " = '" & DisplayMember.Replace("'", "''") & "'"
         Else
             dvFilterRows.RowFilter = DataTables.Item(DataTableIndex).Columns.Item(1).ColumnName & " = " & DisplayMember
         End If
@@ -411,9 +412,13 @@ Public Class EnhancedDataGrid
 
 
     Private Sub EnhancedDataGrid_DataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DataSourceChanged
+        ' The view and position bound before are unhooked first, whether the source is cleared or
+        ' replaced.
+        If m_dvSource IsNot Nothing Then RemoveHandler m_dvSource.ListChanged, AddressOf OnListChanged
+        If m_objCM IsNot Nothing Then RemoveHandler m_objCM.PositionChanged, AddressOf p_GridPositionChanged
+        m_dvSource = Nothing
+        RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
         If DataSource Is Nothing Then
-            ' With no source there is no view or position to unhook from, only the grid's own click.
-            RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
         Else
             Dim dv1 As DataView = Nothing
             If TypeOf (Me.DataSource) Is DataTable Then
@@ -424,6 +429,7 @@ Public Class EnhancedDataGrid
 
             AddHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
             AddHandler dv1.ListChanged, AddressOf OnListChanged
+            m_dvSource = dv1
             ' The grid must already sit in a parent control when DataSource is set, since the
             ' parent's BindingContext supplies the CurrencyManager.
             AddHandler Me.Parent.BindingContext.Item(Me.DataSource).PositionChanged, AddressOf p_GridPositionChanged
@@ -528,8 +534,9 @@ Public Class EnhancedDataGrid
                         ' A column gets the combo box when its name equals a lookup table's
                         ' TableName.
                         If col.ColumnName = DataTables.Item(index).TableName Then
-                            ' DataColumn rejects a DataType change once the column holds data.
-                            col.DataType = Type.GetType("System.String")
+                            ' DataColumn rejects a DataType change once the column holds data, so a
+                            ' filled column keeps its type.
+                            If tableAuthors.Rows.Count = 0 Then col.DataType = Type.GetType("System.String")
                             With ComboBox
                                 .DropDownStyle = ComboBoxStyle.DropDownList
                                 .DataSource = DataTables.Item(index)
@@ -579,7 +586,7 @@ Public Class EnhancedDataGrid
         Try
             Me.Item(m_hitTestGrid.Row, m_hitTestGrid.Column) = CType(sender, ComboBox).Text
         Catch ex As Exception
-            Me.Item(0, 0) = CType(sender, ComboBox).Text
+            ' With no cell under the last hit test, no cell is written.
         End Try
     End Sub
 
@@ -988,7 +995,7 @@ Public Class EnhancedDataGrid
             CType(Me.DataSource, DataView).AllowNew = True
         End If
 
-        If CType(Me.DataSource, DataTable).Rows.Count = 0 Then
+        If TypeOf (Me.DataSource) Is DataTable AndAlso CType(Me.DataSource, DataTable).Rows.Count = 0 Then
             CType(Me.DataSource, DataTable).DefaultView.AllowNew = True
         End If
         Dim bm As BindingManagerBase = Me.Parent.BindingContext.Item(Me.DataSource)
@@ -1019,12 +1026,15 @@ Public Class EnhancedDataGrid
     Private Sub OnListChanged(ByVal sender As Object, ByVal args As System.ComponentModel.ListChangedEventArgs)
         If args.ListChangedType = System.ComponentModel.ListChangedType.ItemDeleted Then
             'Force deletions to be committed immediately (so that what's shown by datagrid is in-sync)
+            ' Only deleted rows are committed; other pending inserts and edits stay pending.
             If TypeOf (Me.DataSource) Is DataTable Then
-                ' AcceptChanges commits every pending change in the table, not only the
-                ' deleted row.
-                CType(Me.DataSource, DataTable).AcceptChanges()
+                For Each drDeleted As DataRow In CType(Me.DataSource, DataTable).Select("", "", DataViewRowState.Deleted)
+                    drDeleted.AcceptChanges()
+                Next
             ElseIf TypeOf (Me.DataSource) Is DataView Then
-                CType(Me.DataSource, DataView).Table.AcceptChanges()
+                For Each drDeleted As DataRow In CType(Me.DataSource, DataView).Table.Select("", "", DataViewRowState.Deleted)
+                    drDeleted.AcceptChanges()
+                Next
             End If
         End If
         If args.ListChangedType = System.ComponentModel.ListChangedType.ItemChanged Then 'might not be needed (unless someone calls BindingContext.Item().EndEdit()) - most of the time, when you stop editting, this should be called, so the ListChanged gets fired.

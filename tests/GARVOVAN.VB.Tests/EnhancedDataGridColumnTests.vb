@@ -30,8 +30,13 @@ Public Class EnhancedDataGridColumnTests
         dtStatus.Columns.Add("Value", GetType(String))
         dtStatus.Columns.Add("Text", GetType(String))
         dtStatus.Rows.Add("Open", "Open order")
+        ' A lookup named after the filled Decimal column leaves that column's type as it is.
+        Dim dtPrice As New DataTable("Price")
+        dtPrice.Columns.Add("Value", GetType(Decimal))
+        dtPrice.Columns.Add("Text", GetType(String))
         m_grid.DataSource = dt
-        m_grid.CreateAutoColumn(dtStatus)
+        m_grid.CreateAutoColumn(dtPrice, dtStatus)
+        Assert.AreEqual(GetType(Decimal), dt.Columns("Price").DataType)
 
         Dim cols As GridColumnStylesCollection = m_grid.TableStyles("Sales").GridColumnStyles
         Assert.AreEqual(5, cols.Count)

@@ -47,9 +47,11 @@ Public Class EnhancedDataGridTests
         Assert.AreEqual("Item1", m_grid.GetDataRowView(1)("Name"))
         CollectionAssert.Contains(lstSeen, 2)
 
+        dt.Rows(0)("Name") = "Changed"
         m_grid.DeleteCurrentRowView()
         Assert.AreEqual(4, dt.Rows.Count)
         Assert.AreEqual(0, dt.Select("ID = 2").Length)
+        Assert.AreEqual(DataRowState.Modified, dt.Rows(0).RowState)
 
         dt.DefaultView.RowFilter = "Active = True"
         Assert.AreEqual(2, m_grid.GetRecordCount())
@@ -74,6 +76,20 @@ Public Class EnhancedDataGridTests
         Assert.AreEqual(3, m_grid.GetRecordCount())
         m_grid.GoToFirst()
         Assert.AreEqual(3, m_grid.GetCurrentRowView()("ID"))
+        m_grid.AddNewToCurrentRowView()
+        m_grid.GetCurrentRowView()("ID") = 9
+        m_grid.EndCurrentRowViewEdit()
+        Assert.AreEqual(4, m_grid.GetRecordCount())
+
+        ' After rebinding, a deletion raises one change, and the view left behind raises none.
+        Dim dvOther As New DataView(MakeTable(2))
+        m_grid.DataSource = dvOther
+        m_grid.DataSource = dv
+        Dim intChanges As Integer = 0
+        AddHandler m_grid.CurrentRowViewChanged, Sub(drv) intChanges += 1
+        dvOther.Delete(0)
+        m_grid.DeleteCurrentRowView()
+        Assert.AreEqual(1, intChanges)
     End Sub
 
     <Test> Public Sub IndexOfFindsValueInLookupTable()
