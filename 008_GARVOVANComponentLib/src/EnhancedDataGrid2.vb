@@ -17,6 +17,7 @@ Public Class EnhancedDataGrid2
     Private tltColHeader As System.Windows.Forms.ToolTip
     Private m_bolRowClicked As Boolean
     Private m_strColHeader As String
+    Private m_Table As DataTable
 
     Public Event CurrentRowViewChanged(ByVal currentRowView As System.Data.DataRowView) Implements IComponentLib.CurrentRowViewChanged
 
@@ -63,9 +64,9 @@ Public Class EnhancedDataGrid2
                             Dim e As New System.ComponentModel.CancelEventArgs()
                             RaiseEvent RowColumnDeleting(e)
                             If Not e.Cancel Then
-                                dvDetail.AllowDelete = True
                                 Dim drv As DataRowView = dvDetail.Item(Me.CurrentRowIndex)
                                 If Not drv.IsNew Then
+                                    dvDetail.AllowDelete = True
                                     drv.Delete()
                                 End If
 
@@ -96,11 +97,11 @@ Public Class EnhancedDataGrid2
                             Dim e As New System.ComponentModel.CancelEventArgs()
                             RaiseEvent RowColumnDeleting(e)
                             If Not e.Cancel Then
-                                dvDetail.AllowDelete = True
                                 Dim drv As DataRowView = dvDetail.Item(Me.CurrentRowIndex)
                                 If drv.IsNew Then
                                     Return False
                                 End If
+                                dvDetail.AllowDelete = True
 
                             End If
                             m_bolRowClicked = False
@@ -138,25 +139,28 @@ Public Class EnhancedDataGrid2
 
     ''' <summary>
     ''' Deletion starts closed for every new source. DataSource is expected to be a DataView. Any
-    ''' exception here is swallowed, and the grid is then left unconfigured.
+    ''' exception here is swallowed, and the grid is then left unconfigured. The handlers on the
+    ''' table bound before are removed first, whether the source is cleared or replaced.
     ''' </summary>
     Private Sub EnhancedDataGrid2_DataSourceChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.DataSourceChanged
         Try
-            Dim dvDetail As DataView = CType(Me.DataSource, DataView)
-            dvDetail.AllowDelete = False
-            Dim p_Table As DataTable = dvDetail.Table
-
-            If DataSource Is Nothing Then
+            Dim p_Table As DataTable = m_Table
+            m_Table = Nothing
+            If p_Table IsNot Nothing Then
 
                 RemoveHandler p_Table.RowChanging, New DataRowChangeEventHandler(AddressOf p_RowChanging)
                 RemoveHandler p_Table.RowDeleted, New DataRowChangeEventHandler(AddressOf p_RowDeleted)
                 RemoveHandler p_Table.ColumnChanging, New DataColumnChangeEventHandler(AddressOf p_ColumnChanging)
                 RemoveHandler p_Table.ColumnChanged, New DataColumnChangeEventHandler(AddressOf p_ColumnChanged)
 
-            Else
+            End If
+            If DataSource IsNot Nothing Then
+                Dim dvDetail As DataView = CType(Me.DataSource, DataView)
+                dvDetail.AllowDelete = False
+                p_Table = dvDetail.Table
 
                 ' Defaults are chosen by comparing type names. Date gets the string "1 Jan 1753",
-                ' which the column converts. Every type not listed gets 0.
+                ' which the column converts. Every type not listed gets 0 where it can take it.
                 For Each c As DataColumn In p_Table.Columns
 
                     Dim dType As String
@@ -169,12 +173,17 @@ Public Class EnhancedDataGrid2
                     ElseIf dType = GetType(Date).ToString Then
                         c.DefaultValue = "1 Jan 1753"
                     Else
-                        c.DefaultValue = 0
+                        ' An auto-increment column, or a type that cannot take 0, keeps no default.
+                        Try
+                            c.DefaultValue = 0
+                        Catch ex As Exception
+                        End Try
                     End If
 
                 Next
 
                 ' Handlers are added on each source change.
+                m_Table = p_Table
                 AddHandler p_Table.RowChanging, New DataRowChangeEventHandler(AddressOf p_RowChanging)
                 AddHandler p_Table.RowDeleted, New DataRowChangeEventHandler(AddressOf p_RowDeleted)
                 AddHandler p_Table.ColumnChanging, New DataColumnChangeEventHandler(AddressOf p_ColumnChanging)
@@ -268,7 +277,7 @@ Public Class EnhancedDataGrid2
         ' Decimal values are rounded to the number of digits after "." in the column's Format. For
         ' example, "#,####0.000" gives 3, so 2.34567 is passed to Functions.Round with 3. A Format
         ' with no "." leaves the value unrounded.
-        If e.Column.DataType Is GetType(Decimal) Then
+        If e.Column.DataType Is GetType(Decimal) AndAlso Not IsDBNull(e.ProposedValue) Then
             Dim _TableStyle As EnhancedDataGridTableStyle = CType(Me.TableStyles(0), EnhancedDataGridTableStyle)
             Dim objColStyle As EnhancedDataGridTextColumn = _TableStyle.GetDataGridColumnStyle(e.Column.ColumnName)
             If Not objColStyle Is Nothing Then

@@ -15,6 +15,7 @@ Public Class EnhancedDataGrid2Tests
         m_dt.Columns.Add("Due", GetType(DateTime))
         m_dt.Columns.Add("Taxed", GetType(Boolean))
         m_dt.Columns.Add("Unit", GetType(String))
+        m_dt.Columns.Add("ID", GetType(Integer)).AutoIncrement = True
         m_dt.Rows.Add("Bolt", 2, 1.5D, New DateTime(2024, 3, 5), True, "pcs")
         m_dt.Rows.Add("Nut", 5, 0.25D, New DateTime(2024, 3, 6), False, "box")
         m_dt.AcceptChanges()
@@ -69,6 +70,13 @@ Public Class EnhancedDataGrid2Tests
         Ui.Type("^n")
         Assert.AreEqual(3, m_dv.Count)
         Assert.IsTrue(m_dv(2).IsNew)
+        ' Ctrl+Delete on the pending new row deletes nothing and leaves deletion closed.
+        bolCancel = False
+        Ui.ClickCell(m_grid, 2, 1)
+        Ui.Key(m_grid, "Delete", "Control_L")
+        Assert.AreEqual(3, m_dv.Count)
+        Assert.IsFalse(m_dv.AllowDelete)
+        bolCancel = True
         m_dv(2).CancelEdit()
 
         Ui.ClickCell(m_grid, 0, 1)
@@ -100,6 +108,17 @@ Public Class EnhancedDataGrid2Tests
         Assert.AreEqual(2.346D, m_dt.Rows(0)("Price"))
         m_dv(0).EndEdit()
         CollectionAssert.IsSubsetOf(New String() {"changing Price", "changed Price", "row Change"}, lstEvents)
+        m_dv(0)("Price") = DBNull.Value
+        Assert.IsTrue(IsDBNull(m_dt.Rows(0)("Price")))
+
+        ' Bound to another view and then cleared, the grid raises each change once, then none.
+        m_grid.DataSource = New DataView(m_dt)
+        lstEvents.Clear()
+        m_dt.Rows(1)("Qty") = 7
+        Assert.AreEqual(1, lstEvents.FindAll(Function(s) s = "changing Qty").Count)
+        m_grid.DataSource = Nothing
+        m_dt.Rows(1)("Qty") = 8
+        Assert.AreEqual(1, lstEvents.FindAll(Function(s) s = "changing Qty").Count)
     End Sub
 
     <Test> Public Sub NumericCellIsEditedInGeneralForm()
