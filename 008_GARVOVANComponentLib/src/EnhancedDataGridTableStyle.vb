@@ -531,6 +531,8 @@ Public Class EnhancedDataGridTextColumn
             sqlAdapter = New SqlDataAdapter(DataObject)
             dtTemp = New DataTable()
             sqlAdapter.Fill(dtTemp)
+            ' The command gets its text back, so the next click rewrites the original again.
+            DataObject.CommandText = m_strOriginalCmdTxt
 
             sender.DataSource = dtTemp
         End If

@@ -612,6 +612,7 @@ Public Class DropDownTableButton
                         Dim adp As New SqlClient.SqlDataAdapter(cmd)
                         Dim dt As New DataTable
                         adp.Fill(dt)
+                        cmd.CommandText = m_objfrmDataGrid.m_strOriginalCmdTxt
                         ' Goes through the DataSource property, which routes by Type.
                         sender.DataSource = dt
                     End If
@@ -651,6 +652,7 @@ Public Class DropDownTableButton
                             Dim adp As New SqlClient.SqlDataAdapter(cmd)
                             Dim dt As New DataTable
                             adp.Fill(dt)
+                            cmd.CommandText = m_objfrmTreeView.m_strOriginalCmdTxt
                             sender.DataSource = dt
                         End If
                     End If

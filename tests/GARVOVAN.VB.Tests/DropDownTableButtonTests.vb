@@ -198,7 +198,7 @@ Public Class DropDownTableButtonTests
         cn.Open()
         Call New SqlCommand("CREATE TABLE Fruit (ID nvarchar(10), Description nvarchar(50)); INSERT INTO Fruit VALUES ('A1', 'Apple'); INSERT INTO Fruit VALUES ('B2', 'Banana'); INSERT INTO Fruit VALUES ('A3', 'Apricot')", cn).ExecuteNonQuery()
         m_ddtb.EmptyWhenLoad = True
-        ' The host supplies the command on each ClickOnEmpty, since opening rewrites its text.
+        ' The host supplies the command on each ClickOnEmpty, since a search rewrites its text.
         AddHandler m_ddtb.ClickOnEmpty, Sub(s) s.DataObject = New SqlCommand("SELECT ID, Description FROM Fruit", cn)
         ClickButton()
         Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
@@ -291,7 +291,7 @@ Public Class DropDownTableButtonTests
     <Test> Public Sub TreeViewEmptyWhenLoadRunsTheSchemaOnlyQuery()
         Dim cn As New SqlConnection("Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("GARVOVAN_SQL_PORT") & ";Initial Catalog=DropDownTree;User ID=sa;Password=x")
         cn.Open()
-        Call New SqlCommand("CREATE TABLE IF NOT EXISTS Dim (strID nvarchar(10), strDescription nvarchar(50), strDimensionID nvarchar(10))", cn).ExecuteNonQuery()
+        Call New SqlCommand("CREATE TABLE IF NOT EXISTS Dim (strID nvarchar(10), strDescription nvarchar(50), strDimensionID nvarchar(10)); INSERT INTO Dim VALUES ('ALL', 'All', '')", cn).ExecuteNonQuery()
         m_ddtb.Type = DropDownTableButton.enumDropDownType.TreeView
         m_ddtb.EmptyWhenLoad = True
         m_ddtb.DataObject = New SqlCommand("SELECT strID, strDescription, strDimensionID FROM Dim", cn)
@@ -299,7 +299,9 @@ Public Class DropDownTableButtonTests
         Assert.Catch(Of Exception)(Sub() CType(Member(m_ddtb, "btn"), Button).PerformClick())
         Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
         Assert.AreEqual(3, CType(m_ddtb.DataSource, DataTable).Columns.Count)
-        Assert.AreEqual("SELECT TOP 0 strID, strDescription, strDimensionID FROM Dim", m_ddtb.DataObject.CommandText)
+        Assert.AreEqual(0, CType(m_ddtb.DataSource, DataTable).Rows.Count)
+        ' The command keeps its own text for the next click.
+        Assert.AreEqual("SELECT strID, strDescription, strDimensionID FROM Dim", m_ddtb.DataObject.CommandText)
         cn.Close()
     End Sub
 

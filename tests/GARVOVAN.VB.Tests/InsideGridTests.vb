@@ -44,6 +44,37 @@ Public Class InsideGridTests
         Assert.AreEqual("PCS", dt.Rows(1)("Unit"))
     End Sub
 
+    <Test> Public Sub TableStyleEmptyWhenLoadLoadsTheSchemaOnEveryClick()
+        Dim cn As New SqlClient.SqlConnection("Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("GARVOVAN_SQL_PORT") & ";Initial Catalog=InsideGrid" & Guid.NewGuid().ToString("N").Substring(0, 8) & ";User ID=sa;Password=x")
+        cn.Open()
+        Call New SqlClient.SqlCommand("CREATE TABLE Part (ID nvarchar(10), Description nvarchar(50)); INSERT INTO Part VALUES ('P1', 'Pin')", cn).ExecuteNonQuery()
+        Dim dt As DataTable = Lookup("Item", "Note")
+        dt.Rows.Add("", "")
+        Dim grid As New EnhancedDataGrid2 With {.Width = 500, .Height = 200}
+        m_frm = Ui.Host(grid)
+        grid.DataSource = New DataView(dt)
+        Dim style As New EnhancedDataGridTableStyle With {.MappingName = dt.TableName}
+        style.AddColumnStyle("Item", "Item", 120, colType:=EnhancedDataGridTableStyle.enumType.grdDropDown)
+        style.AddColumnStyle("Note", "Note", 120)
+        grid.AddTableStyle(style)
+        Dim colItem As EnhancedDataGridTextColumn = CType(style.GridColumnStyles(0), EnhancedDataGridTextColumn)
+        colItem.EmptyWhenLoad = True
+        colItem.DataObject = New SqlClient.SqlCommand("SELECT ID, Description FROM Part", cn)
+        For intClick As Integer = 1 To 2
+            Ui.ClickCell(grid, 0, 1)
+            Ui.ClickCell(grid, 0, 0)
+            Ui.Click(colItem.TextBox.Controls(0))
+            Dim frmGrid As frmDataGrid = Application.OpenForms.OfType(Of frmDataGrid)().Single()
+            Dim dtLoaded As DataTable = CType(CType(Member(frmGrid, "dg"), DataGrid).DataSource, DataTable)
+            Assert.AreEqual(2, dtLoaded.Columns.Count)
+            Assert.AreEqual(0, dtLoaded.Rows.Count)
+            frmGrid.Close()
+            Ui.Activate(m_frm)
+        Next
+        Assert.AreEqual("SELECT ID, Description FROM Part", colItem.DataObject.CommandText)
+        cn.Close()
+    End Sub
+
     <Test> Public Sub TableStyleDropDownColumnsRaiseOnSelectAndFillTheCell()
         Dim dt As DataTable = Lookup("Item", "Group")
         dt.Rows.Add("", "")
