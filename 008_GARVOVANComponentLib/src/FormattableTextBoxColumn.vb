@@ -20,6 +20,11 @@ Public Class FormattableTextBoxColumn
         End If
 
         MyBase.Paint(g, bounds, source, rowNum, backBrush, foreBrush, alignToRight)
+        ' The brushes made above are released once the cell is painted.
+        If Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean) Then
+            backBrush.Dispose()
+            foreBrush.Dispose()
+        End If
     End Sub
 
 End Class

@@ -31,9 +31,11 @@ Public Class frmDataGridDatePicker
     Private Sub frmDataGridDatePicker_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         Try
             If Me.Visible Then
-                ' RelatedControl.Text must convert to a date. Empty or non-date text throws here.
-                Me.mCal.SelectionStart = m_RelatedControl.Text
-                Me.mCal.SelectionEnd = m_RelatedControl.Text
+                ' Text that is no date, such as an empty cell's, leaves the calendar's selection.
+                If IsDate(m_RelatedControl.Text) Then
+                    Me.mCal.SelectionStart = m_RelatedControl.Text
+                    Me.mCal.SelectionEnd = m_RelatedControl.Text
+                End If
                 Me.Focus()
             End If
         Catch excp As Exception

@@ -98,7 +98,7 @@ Module modDataGrid
                         sizef = grCurrent.MeasureString(dr.Item(dc.Ordinal).ToString, dgData.Font)
                         ' Math.Max keeps the header-based width as a floor, so a column never
                         ' shrinks below its header.
-                        dgData.TableStyles(0).GridColumnStyles(dc.Ordinal).Width = CInt(Math.Max(sizef.Width + intWidth, dgData.TableStyles(0).GridColumnStyles(dc.Ordinal).Width))
+                        dgData.TableStyles(ts.MappingName).GridColumnStyles(dc.Ordinal).Width = CInt(Math.Max(sizef.Width + intWidth, dgData.TableStyles(ts.MappingName).GridColumnStyles(dc.Ordinal).Width))
                     Next
                 Next
             Catch ex As Exception

@@ -167,5 +167,12 @@ Public Class EnhancedDataGrid2Tests
         Ui.Click(mCal, ptDay)
         Assert.AreEqual(New DateTime(2024, 3, 7), m_dv(1)("Due"))
         frmDate.Close()
+
+        ' An empty date cell opens the calendar too.
+        m_dt.Rows(0)("Due") = DBNull.Value
+        Ui.Activate(m_frm)
+        Ui.ClickCell(m_grid, 0, 3)
+        Ui.Click(Column(3).TextBox.Controls(0))
+        Assert.IsTrue(Application.OpenForms.OfType(Of frmDataGridDatePicker)().Single().Visible)
     End Sub
 End Class
