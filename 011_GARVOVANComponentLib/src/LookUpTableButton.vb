@@ -73,6 +73,7 @@ Public Class LookUpTableButton
         objSearch.ShowDialog()
         ' False when the dialog closed without a successful selection.
         P_isRowSelected = objSearch.isRowSelected
+        objSearch.Dispose()
     End Sub
 #End Region
 

@@ -61,7 +61,7 @@ Partial Class frmLookUpFind
         Me.cmbSearchBy.BackColor = System.Drawing.Color.White
         Me.cmbSearchBy.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
         Me.cmbSearchBy.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.cmbSearchBy.ForeColor = System.Drawing.Color.White
+        Me.cmbSearchBy.ForeColor = System.Drawing.Color.Black
         Me.cmbSearchBy.Location = New System.Drawing.Point(80, 6)
         Me.cmbSearchBy.Name = "cmbSearchBy"
         Me.cmbSearchBy.Size = New System.Drawing.Size(160, 21)

@@ -49,12 +49,13 @@ Public Class frmLookUpFind
     End Sub
 
     Private Sub bindDataToGrid()
-        ' Builds a filter like [Name] like '%ab%' from the chosen column and the trimmed text. The
-        ' brackets allow column names with spaces, and doubling quotes turns O'Brien into
-        ' 'O''Brien'. Empty text gives '%%'. The grid is unbound while the filter changes, so it
-        ' rebuilds its rows even when they come back to an empty view.
+        ' Builds a filter like Convert([Name], 'System.String') like '%ab%' from the chosen column
+        ' and the trimmed text, so number and date columns are searched by their text too. The
+        ' brackets allow column names with spaces, doubling quotes turns O'Brien into 'O''Brien',
+        ' and *, %, [ and ] are matched as themselves. Empty text gives '%%'. The grid is unbound
+        ' while the filter changes, so it rebuilds its rows even when they come back to an empty view.
         dtgSearchBy.DataSource = Nothing
-        P_dTableLookUp.DefaultView.RowFilter = "[" & cmbSearchBy.SelectedItem.ToString & "] like '%" & txtSearchBy.Text.Trim.Replace("'", "''") & "%'"
+        P_dTableLookUp.DefaultView.RowFilter = "Convert([" & cmbSearchBy.SelectedItem.ToString & "], 'System.String') like '%" & System.Text.RegularExpressions.Regex.Replace(txtSearchBy.Text.Trim.Replace("'", "''"), "[*%\[\]]", "[$0]") & "%'"
         dtgSearchBy.DataSource = P_dTableLookUp.DefaultView
         txtSearchBy.Select()
     End Sub
@@ -122,10 +123,11 @@ Public Class frmLookUpFind
                 boolColumn.FalseValue = False
                 boolColumn.MappingName = dtgColumn.ColumnName
                 boolColumn.NullText = ""
-                boolColumn.Width = dtgColumn.MaxLength * 9
+                boolColumn.Width = objGraphic.MeasureString(dtgColumn.ColumnName, objFormDataGrid.HeaderFont).Width + 10
                 tsColStyle.GridColumnStyles.Add(boolColumn)
             End If
         Next i
+        objGraphic.Dispose()
 
         With tsColStyle
             .AlternatingBackColor = Color.Gainsboro

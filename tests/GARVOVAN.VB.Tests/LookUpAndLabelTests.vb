@@ -3,9 +3,11 @@ Public Class LookUpAndLabelTests
         Dim dt As New DataTable()
         dt.Columns.Add("Code", GetType(String))
         dt.Columns.Add("Name", GetType(String))
-        dt.Rows.Add("C1", "Ann Smith")
-        dt.Rows.Add("C2", "Tom O'Neil")
-        dt.Rows.Add("C3", "Bob O'Neil")
+        dt.Columns.Add("Visits", GetType(Integer))
+        dt.Columns.Add("Active", GetType(Boolean))
+        dt.Rows.Add("C1", "Ann Smith", 12, True)
+        dt.Rows.Add("C2", "Tom O'Neil", 3, False)
+        dt.Rows.Add("C3", "Bob O'Neil", 20, True)
         Return dt
     End Function
 
@@ -35,7 +37,14 @@ Public Class LookUpAndLabelTests
         Dim btnLookUp As LookUpTableButton = Nothing
         WithFindDialog(txtCode, txtName, Sub(btn, dt, frmFind)
                                              btnLookUp = btn
-                                             Ui.Type("+{TAB}", "{DOWN}")
+                                             ' The number column is searched by its text; the Boolean column is shown.
+                                             Ui.Type("+{TAB}", "v")
+                                             Ui.Click(frmFind.Controls("txtSearchBy"))
+                                             Ui.Type("2")
+                                             Ui.Click(frmFind.Controls("btnFind"))
+                                             Assert.AreEqual(2, dt.DefaultView.Count)
+                                             Assert.Greater(CType(frmFind.Controls("dtgSearchBy"), DataGrid).TableStyles(0).GridColumnStyles("Active").Width, 0)
+                                             Ui.Type("+{TAB}", "n")
                                              ' Mono's SendKeys types no apostrophe, so the text is put in the box.
                                              frmFind.Controls("txtSearchBy").Text = "o'neil "
                                              Ui.Click(frmFind.Controls("btnFind"))
