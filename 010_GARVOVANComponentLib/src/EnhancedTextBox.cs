@@ -257,8 +257,8 @@ namespace GARVOVAN.ComponentLib
 						e.Handled = !modKeysValidation.IsValidKeyForNumber(e.KeyChar);
 					}
 
-					// Enter is swallowed and sent on as Tab, whatever EnterForTab holds.
-					if (e.KeyChar == '\r') {
+					// With EnterForTab on, Enter is swallowed and sent on as Tab.
+					if (m_EnterForTab && e.KeyChar == '\r') {
 						e.Handled = true;
 						System.Windows.Forms.SendKeys.Send("{Tab}");
 					}

@@ -205,7 +205,7 @@ namespace GARVOVAN.ComponentLib
                     if (modKeysValidation.IsValidKeyForDisableEdit(e.KeyChar))
                         SendKeys.Send("{TAB}");
                 }
-                else if (e.KeyChar == Strings.ChrW(13))
+                else if (m_EnterForTab && e.KeyChar == Strings.ChrW(13))
                 {
                     e.Handled = true;
                     SendKeys.Send("{TAB}");

@@ -131,6 +131,8 @@ namespace GARVOVAN.ComponentLib
                 // Check if the edit is disabled if it's then reject changes
                 if (m_DisableEdit)
                     e.Handled = true;
+                if (!e.Handled)
+                    base.OnKeyPress(e);
             }
             catch (Exception ex) {
                 ProjectData.SetProjectError(ex);

@@ -25,6 +25,8 @@ namespace GARVOVAN.Tests
 			m_frm = Ui.Host(txt, txtNext);
 			Assert.That(txt.ToolTipText, Is.EqualTo("hint"));
 			Assert.That(Ui.PressEnter(txt), Is.SameAs(txtNext));
+			txt.set_EnterForTab(false);
+			Assert.That(Ui.PressEnter(txt), Is.SameAs(txt));
 
 			Ui.InLoop(() => txt.Focus(), () => { });
 			Assert.That(txt.SelectionStart, Is.EqualTo(0));
@@ -158,6 +160,12 @@ namespace GARVOVAN.Tests
 			Ui.Raise(dtp, "OnCloseUp", EventArgs.Empty);
 			Assert.That(dtp.Value, Is.EqualTo(new DateTime(2025, 1, 1)));
 			Assert.That(Ui.PressEnter(dtp), Is.SameAs(txtNext));
+
+			bool bolKeyPress = false;
+			dtp.KeyPress += (s, e) => bolKeyPress = true;
+			Ui.InLoop(() => dtp.Focus(), () => { });
+			Ui.Type("1");
+			Assert.That(bolKeyPress, Is.True);
 		}
 	}
 }
