@@ -231,8 +231,10 @@ namespace GARVOVAN.ComponentLib
             catch (Exception ex)
             {
                 // Exceptions thrown during auto-fill are recorded and then cleared, so a failed
-                // completion leaves the typed text as it is and does not propagate.
+                // completion leaves the typed text as it is and does not propagate. Auto-fill stays
+                // on for the next keystroke.
                 ProjectData.SetProjectError(ex);
+                m_bolDoIt = true;
                 ProjectData.ClearProjectError();
             }
         }
