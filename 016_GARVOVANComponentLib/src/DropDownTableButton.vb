@@ -523,8 +523,8 @@ Public Class DropDownTableButton
                 ' height.
                 m_objfrmDataGrid.Size = New Size(Screen.PrimaryScreen.WorkingArea.Width, Screen.PrimaryScreen.WorkingArea.Height - 20)
             Else
-                If (m_objfrmDataGrid.Size.Height = m_szDataGridSize.Height) _
-                    And (m_objfrmDataGrid.Size.Width = m_szDataGridSize.Width) Then
+                If (m_objfrmDataGrid.Size.Height <> m_szDataGridSize.Height) _
+                    Or (m_objfrmDataGrid.Size.Width <> m_szDataGridSize.Width) Then
                     m_objfrmDataGrid.Size = m_szDataGridSize
                 End If
 
@@ -587,10 +587,10 @@ Public Class DropDownTableButton
                 m_objfrmDataGrid.Visible = Not m_objfrmDataGrid.Visible
                 Exit Sub
             End If
-            ' Or evaluates both operands, so both casts always run. The related control must
-            ' implement IComponentLib and be a TextBox. The block runs unless editing is disabled
-            ' and the box is read-only at the same time.
-            If ((Not DirectCast(m_RelatedControl, IComponentLib).DisableEdit) Or (Not CType(m_RelatedControl, TextBox).ReadOnly)) Then
+            ' OrElse reads ReadOnly only when editing is disabled, so a related date picker that
+            ' allows editing gets through. The block runs unless editing is disabled and the box is
+            ' read-only at the same time.
+            If ((Not DirectCast(m_RelatedControl, IComponentLib).DisableEdit) OrElse (Not CType(m_RelatedControl, TextBox).ReadOnly)) Then
                 If m_EmptyWhenLoad = False Then
                     RaiseEvent BeforeClick(sender, e)
                 Else
@@ -638,7 +638,7 @@ Public Class DropDownTableButton
             ' Inside a data grid the tree opens or closes directly, with no edit checks and no
             ' BeforeClick or ClickOnEmpty.
             If m_bolInDataGrid = False Then
-                If ((Not DirectCast(m_RelatedControl, IComponentLib).DisableEdit) Or (Not CType(m_RelatedControl, TextBox).ReadOnly)) Then
+                If ((Not DirectCast(m_RelatedControl, IComponentLib).DisableEdit) OrElse (Not CType(m_RelatedControl, TextBox).ReadOnly)) Then
                     If m_EmptyWhenLoad = False Then
                         RaiseEvent BeforeClick(sender, e)
                     Else
@@ -708,6 +708,7 @@ Public Class DropDownTableButton
             ' Keeps the button out of the tab order, so Tab moves from the box to the next field.
             ' F4 in the box still opens the list.
             Me.TabStop = False
+            MyBase.OnCreateControl()
 
 
         Catch ex As Exception

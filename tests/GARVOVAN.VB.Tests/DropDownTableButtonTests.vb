@@ -84,6 +84,14 @@ Public Class DropDownTableButtonTests
         Ui.InLoop(Sub() m_txt.Focus())
         Ui.Key(m_txt, "F4")
         Assert.IsTrue(Popup.Visible)
+
+        ' A date picker as the related control opens the grid as well.
+        ClickButton()
+        Dim dtp As New EnhancedDateTimePicker With {.Location = New Point(10, 40)}
+        m_frm.Controls.Add(dtp)
+        m_ddtb.RelatedControl = dtp
+        ClickButton()
+        Assert.IsTrue(Popup.Visible)
     End Sub
 
     <Test> Public Sub FiltersByTheChosenColumnAndCountsRecords()
