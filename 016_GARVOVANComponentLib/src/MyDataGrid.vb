@@ -19,11 +19,13 @@ Public Class MyDataGrid
                         Return MyBase.ProcessCmdKey(msg, keyData)
                 End Select
             End If
+            ' Other keys go to the base grid, which also hands them to the form's menu shortcuts.
+            Return MyBase.ProcessCmdKey(msg, keyData)
         Catch ex As Exception
             Me.ResetText()
         End Try
 
-        ' Keys other than Enter, and any caught exception, return False.
+        ' A caught exception returns False.
         Return blnResult
     End Function 'ProcessCmdKey
 

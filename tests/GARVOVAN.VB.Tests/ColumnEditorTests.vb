@@ -132,5 +132,13 @@ Public Class ColumnEditorTests
         Ui.ClickCell(grid, 1, 0)
         Ui.Type("{ENTER}", "{TAB}")
         Assert.AreEqual(1, intPressed)
+
+        ' Other command keys still reach the form's menu shortcuts.
+        Dim intRefreshed As Integer = 0
+        Dim mnuRefresh As New MenuItem("Refresh", Sub(s, e) intRefreshed += 1, Shortcut.F5)
+        m_frm.Menu = New MainMenu(New MenuItem() {New MenuItem("View", New MenuItem() {mnuRefresh})})
+        Ui.ClickCell(grid, 1, 0)
+        Ui.Key(grid, "F5")
+        Assert.AreEqual(1, intRefreshed)
     End Sub
 End Class
