@@ -400,6 +400,9 @@ Public Class frmDataGrid
             ' "*ab[*]c%".
             If (strChar = "%" Or strChar = "*" Or strChar = "[" Or strChar = "]") And (intIndex > 0 And intIndex < strText.Length - 1) Then
                 strRet += "[" + strChar + "]"
+            ElseIf strChar = "'" Then
+                ' A quote is doubled so it stays inside the filter's quoted pattern.
+                strRet += "''"
             Else
                 strRet += strChar
             End If
@@ -449,6 +452,15 @@ Public Class frmDataGrid
                     Dim strValue As String = String.Empty
                     Dim colName As String = dg.TableStyles(0).GridColumnStyles(m_intReturnColumnIndex).MappingName
                     Dim intIndexDot As Integer
+                    Dim strFilter As String = m_strOriginalCmdTxt
+                    Dim strTemporary As String = String.Empty
+                    ' The trailing ORDER BY is cut off and put back after the condition added below,
+                    ' so the condition lands before it.
+                    Dim intIndexTemporary As Integer = m_strOriginalCmdTxt.LastIndexOf("ORDER BY")
+                    If intIndexTemporary > -1 Then
+                        strTemporary = " " & m_strOriginalCmdTxt.Substring(intIndexTemporary).Trim
+                        strFilter = strFilter.Remove(intIndexTemporary, strFilter.Length - intIndexTemporary)
+                    End If
 
                     If m_RelatedControl Is Nothing Then
                         If Not ddtb.RelatedControl.Text.Trim = String.Empty Then
@@ -483,9 +495,9 @@ Public Class frmDataGrid
                             ' An upper-case "WHERE " with its space in the base query decides
                             ' between AND and WHERE.
                             If Not m_strOriginalCmdTxt.IndexOf("WHERE ") = -1 Then
-                                strSQL = m_strOriginalCmdTxt + " AND " + colName + " = @RelatedValue"
+                                strSQL = strFilter + " AND " + colName + " = @RelatedValue" + strTemporary
                             Else
-                                strSQL = m_strOriginalCmdTxt + " WHERE " + colName + " = @RelatedValue"
+                                strSQL = strFilter + " WHERE " + colName + " = @RelatedValue" + strTemporary
                             End If
                         End If
                     Else
@@ -511,15 +523,6 @@ Public Class frmDataGrid
                                         End If
                                     End If
                                 End If
-                            End If
-                            Dim strFilter As String = m_strOriginalCmdTxt
-                            Dim strTemporary As String = String.Empty
-                            ' The trailing ORDER BY is cut off and appended after the added
-                            ' condition, so the condition lands before it.
-                            Dim intIndexTemporary As Integer = m_strOriginalCmdTxt.LastIndexOf("ORDER BY")
-                            If intIndexTemporary > -1 Then
-                                strTemporary = " " & m_strOriginalCmdTxt.Substring(intIndexTemporary).Trim
-                                strFilter = strFilter.Remove(intIndexTemporary, strFilter.Length - intIndexTemporary)
                             End If
                             strValue = m_RelatedControl.Text.Trim
                             If Not m_strOriginalCmdTxt.IndexOf("WHERE ") = -1 Then

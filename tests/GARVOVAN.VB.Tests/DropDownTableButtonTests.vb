@@ -138,6 +138,12 @@ Public Class DropDownTableButtonTests
         ClickButton()
         Assert.AreEqual("", m_dt.DefaultView.RowFilter)
         Assert.AreEqual(1, Grid.CurrentCell.RowNumber)
+        ClickButton()
+
+        m_txt.Text = "a'*"
+        ClickButton()
+        Assert.AreEqual("[ID] LIKE 'a''*'", m_dt.DefaultView.RowFilter)
+        Assert.AreEqual(0, m_dt.DefaultView.Count)
     End Sub
 
     <Test> Public Sub PickingARowRaisesOnSelectedAndFillsTheBox()
@@ -207,7 +213,7 @@ Public Class DropDownTableButtonTests
         Call New SqlCommand("CREATE TABLE Fruit (ID nvarchar(10), Description nvarchar(50)); INSERT INTO Fruit VALUES ('A1', 'Apple'); INSERT INTO Fruit VALUES ('B2', 'Banana'); INSERT INTO Fruit VALUES ('A3', 'Apricot')", cn).ExecuteNonQuery()
         m_ddtb.EmptyWhenLoad = True
         ' The host supplies the command on each ClickOnEmpty, since a search rewrites its text.
-        AddHandler m_ddtb.ClickOnEmpty, Sub(s) s.DataObject = New SqlCommand("SELECT ID, Description FROM Fruit", cn)
+        AddHandler m_ddtb.ClickOnEmpty, Sub(s) s.DataObject = New SqlCommand("SELECT ID, Description FROM Fruit ORDER BY Description", cn)
         ClickButton()
         Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
         Dim dtLoaded As DataTable = CType(m_ddtb.DataSource, DataTable)
@@ -230,7 +236,7 @@ Public Class DropDownTableButtonTests
             m_txt.Text = "B2"
             ClickButton()
             Assert.AreEqual(1, CType(m_ddtb.DataSource, DataTable).Rows.Count)
-            StringAssert.EndsWith("WHERE ID = @RelatedValue", m_ddtb.DataObject.CommandText)
+            StringAssert.EndsWith("WHERE ID = @RelatedValue ORDER BY Description", m_ddtb.DataObject.CommandText)
             Ui.ClickCell(Grid, 0, 1)
             Ui.Type("{ENTER}")
             Assert.AreEqual("B2", m_txt.Text)
