@@ -138,18 +138,20 @@ Public Class frmTreeView
     Private Sub p_FillTextBox(ByVal objNode As DropDownTreeViewNode)
         ' Without m_RelatedControl, the choice goes through ddtvBtn. Otherwise m_RelatedControl
         ' must sit in a DataGrid, and the code is written both to it and to the grid's current
-        ' cell.
+        ' cell. A handler that sets Cancel leaves the text and the cell unchanged.
         If m_RelatedControl Is Nothing Then 'Raise event in DropDownTreeView
             Dim IsCancel As Boolean = ddtvBtn.RaisingOnTreeSelectedEvent(objNode.Data)
-            ddtvBtn.RelatedControl.Text = objNode.Data.strID
+            If Not IsCancel Then ddtvBtn.RelatedControl.Text = objNode.Data.strID
             Me.Visible = False
             ddtvBtn.RelatedControl.Focus()
 
         Else
             Dim IsCancel As Boolean = RaisingOnSelectedEvent(objNode.Data)
             Dim objdatagrid As DataGrid = CType(m_RelatedControl.Parent, DataGrid)
-            m_RelatedControl.Text = objNode.Data.strID
-            objdatagrid.Item(objdatagrid.CurrentCell) = objNode.Data.strID
+            If Not IsCancel Then
+                m_RelatedControl.Text = objNode.Data.strID
+                objdatagrid.Item(objdatagrid.CurrentCell) = objNode.Data.strID
+            End If
             Me.Visible = False
             m_RelatedControl.Focus()
         End If
@@ -162,7 +164,8 @@ Public Class frmTreeView
             ' Add throw on the first repeated text.
             tmpNodes.Clear()
             m_htNodes.Clear()
-            p_SetNodes(tmpNodes, m_dataSource, String.Empty)
+            ' A table with no rows leaves the tree empty.
+            If m_dataSource.Rows.Count > 0 Then p_SetNodes(tmpNodes, m_dataSource, String.Empty)
         End If
     End Sub
 
@@ -283,6 +286,7 @@ Public Class frmTreeView
         Try
             m_IsNextClicked = True
             p_FindSequenceNext(txtKeyWord.Text.Trim.ToLower)
+            m_IsNextClicked = False
         Catch ex As Exception
             Throw ex
         End Try

@@ -269,7 +269,11 @@ Public Class DropDownTableButtonTests
         m_ddtb.FieldsMappingName = New String() {"Code", "Name", "ParentCode"}
         m_ddtb.DataSource = dtTree
         Dim lstPicked As New List(Of String)
-        AddHandler m_ddtb.OnSelectedTree, Sub(s, e) lstPicked.Add(e.Data.strDescription)
+        Dim bolCancel As Boolean = False
+        AddHandler m_ddtb.OnSelectedTree, Sub(s, e)
+                                              lstPicked.Add(e.Data.strDescription)
+                                              e.Cancel = bolCancel
+                                          End Sub
         m_txt.Text = "FRU"
         ClickButton()
 
@@ -300,6 +304,14 @@ Public Class DropDownTableButtonTests
         Assert.AreEqual("APL", m_txt.Text)
         Assert.AreEqual(New String() {"Apple"}, lstPicked.ToArray())
         Assert.IsFalse(frmTree.Visible)
+
+        ' A handler that cancels the pick leaves the box as it was.
+        bolCancel = True
+        ClickButton()
+        Ui.ClickNode(trv.Nodes(0))
+        Ui.Type("{ENTER}")
+        Assert.AreEqual("APL", m_txt.Text)
+        Assert.AreEqual(New String() {"Apple", "All"}, lstPicked.ToArray())
     End Sub
 
     <Test> Public Sub TreeViewEmptyWhenLoadRunsTheSchemaOnlyQuery()
@@ -309,9 +321,11 @@ Public Class DropDownTableButtonTests
         m_ddtb.Type = DropDownTableButton.enumDropDownType.TreeView
         m_ddtb.EmptyWhenLoad = True
         m_ddtb.DataObject = New SqlCommand("SELECT strID, strDescription, strDimensionID FROM Dim", cn)
-        ' The empty tree cannot be built: p_GetAllIDInString takes a character off an empty list.
-        Assert.Catch(Of Exception)(Sub() CType(Member(m_ddtb, "btn"), Button).PerformClick())
+        ClickButton()
         Assert.AreEqual(New String() {"ClickOnEmpty"}, m_lstEvents.ToArray())
+        Dim frmTree As Form = CType(Member(m_ddtb, "m_objfrmTreeView"), Form)
+        Assert.IsTrue(frmTree.Visible)
+        Assert.AreEqual(0, CType(Member(frmTree, "trvMain"), TreeView).Nodes.Count)
         Assert.AreEqual(3, CType(m_ddtb.DataSource, DataTable).Columns.Count)
         Assert.AreEqual(0, CType(m_ddtb.DataSource, DataTable).Rows.Count)
         ' The command keeps its own text for the next click.
