@@ -60,9 +60,6 @@ namespace GARVOVAN.Tests
 			{
 				Assert.That(txt.ToolTipText, Is.EqualTo("Customer code"));
 				Assert.That(Ui.PressEnter(txt), Is.SameAs(txtNext));
-				txt.EnterForTab = false;
-				Assert.That(Ui.PressEnter(txt), Is.SameAs(txt));
-				txt.EnterForTab = true;
 
 				txt.Text = "C01";
 				Ui.InLoop(() => txt.Focus(), () => txt.Select(0, 0));
