@@ -46,6 +46,11 @@ Public Class EnhancedDataGridColumnTests
         Assert.IsTrue(CType(cols("Status"), DataGridTextBoxColumn).TextBox.Controls.Contains(m_grid.ComboBox))
         Assert.AreSame(dtStatus, m_grid.ComboBox.DataSource)
         Assert.AreEqual("Text", m_grid.ComboBox.DisplayMember)
+
+        ' Made again over another lookup, the combo's new selection writes into no cell.
+        m_grid.TableStyles.Clear()
+        m_grid.CreateAutoColumn(dtPrice, dtStatus.Copy())
+        Assert.AreEqual("A", dt.Rows(0)("Code"))
     End Sub
 
     ''' <summary>Right-clicks a column's header and, once its menu is open, presses the keys (X keysym names) in it.</summary>
