@@ -231,7 +231,6 @@ namespace GARVOVAN.SystemManager
 			try
 			{
 				cmd.CommandText = p_GenerateSelectCommandString(strTableName, false);
-				cmd.Connection = m_sqlConnection;
 			}
 			catch (Exception ex) { throw ex; }
 
@@ -249,7 +248,6 @@ namespace GARVOVAN.SystemManager
 				{
 					cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
 				}
-				cmd.Connection = m_sqlConnection;
 			}
 			catch (Exception ex) { throw ex; }
 			finally { m_ParameterList.Clear(); }
@@ -270,7 +268,6 @@ namespace GARVOVAN.SystemManager
 					if (ParameterItem.isKey)
 						cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
 				}
-				cmd.Connection = m_sqlConnection;
 			}
 			catch (Exception ex) { throw ex; }
 			finally { m_ParameterList.Clear();}
@@ -290,7 +287,6 @@ namespace GARVOVAN.SystemManager
 					if (ParameterItem.isKey)
 						cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
 				}
-				cmd.Connection= m_sqlConnection;
 			}
 			catch (Exception ex) { throw ex; }
 			finally { m_ParameterList.Clear(); }

@@ -418,8 +418,7 @@ Public Class EnhancedDataGrid
         If m_objCM IsNot Nothing Then RemoveHandler m_objCM.PositionChanged, AddressOf p_GridPositionChanged
         m_dvSource = Nothing
         RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
-        If DataSource Is Nothing Then
-        Else
+        If DataSource IsNot Nothing Then
             Dim dv1 As DataView = Nothing
             If TypeOf (Me.DataSource) Is DataTable Then
                 dv1 = CType(Me.DataSource, DataTable).DefaultView

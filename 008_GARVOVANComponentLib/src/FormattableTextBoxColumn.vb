@@ -14,14 +14,15 @@ Public Class FormattableTextBoxColumn
         ' When AutoRowColor is off, each row is painted with the colour the grid returns for
         ' that row, and text uses the grid's ForeColor. Otherwise the grid's brushes are used
         ' unchanged.
-        If Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean) Then
+        Dim bolOwnBrushes As Boolean = Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean)
+        If bolOwnBrushes Then
             backBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).RowColor(rowNum), Color))
             foreBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid), DataGrid).ForeColor)
         End If
 
         MyBase.Paint(g, bounds, source, rowNum, backBrush, foreBrush, alignToRight)
         ' The brushes made above are released once the cell is painted.
-        If Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean) Then
+        If bolOwnBrushes Then
             backBrush.Dispose()
             foreBrush.Dispose()
         End If
