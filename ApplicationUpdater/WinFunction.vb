@@ -5,7 +5,7 @@ Public Class WinFunction
     Dim objProps() As System.Reflection.FieldInfo = objData.GetType().GetFields()
 
     For j As Integer = 0 To (objProps.Length - 1)
-      Dim p As System.Reflection.FieldInfo = CType(objProps(j), System.Reflection.FieldInfo)
+      Dim p As System.Reflection.FieldInfo = objProps(j)
 
       If p.Name.StartsWith("J_") = False Then
         ' Column ordinal j is the field's index, and J_ fields still take an index, so columns
@@ -77,7 +77,7 @@ Public Class WinFunction
     Dim objProps() As System.Reflection.FieldInfo = objData.GetType().GetFields()
 
     For j As Integer = 0 To (objProps.Length - 1)
-      Dim p As System.Reflection.FieldInfo = CType(objProps(j), System.Reflection.FieldInfo)
+      Dim p As System.Reflection.FieldInfo = objProps(j)
       If p.Name.StartsWith("J_") = False Then
         ' Same position rule as the SqlCe overload: column j fills field j, J_ fields use up an
         ' index, and extra fields are left alone.
@@ -141,7 +141,7 @@ Public Class WinFunction
     Dim objProps() As System.Reflection.FieldInfo = objData.GetType().GetFields()
 
     For i As Integer = 0 To (objProps.Length - 1)
-      Dim p As System.Reflection.FieldInfo = CType(objProps(i), System.Reflection.FieldInfo)
+      Dim p As System.Reflection.FieldInfo = objProps(i)
       If p.FieldType IsNot GetType(System.Collections.ArrayList) Then
         If p.FieldType Is GetType(System.String) OrElse
            p.FieldType Is GetType(System.Int32) OrElse

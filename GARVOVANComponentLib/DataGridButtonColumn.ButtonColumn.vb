@@ -15,14 +15,14 @@ Partial Public Class DataGridButtonColumn
 
         Protected Overrides Sub Paint(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal source As CurrencyManager, ByVal rowNum As Integer, ByVal backBrush As Brush, ByVal foreBrush As Brush, ByVal alignToRight As Boolean)
             p_SetColumnIndex()
-            Dim bolPressed As Boolean = tmrRedraw.Enabled AndAlso ptRedraw.X = rowNum AndAlso ptRedraw.Y = intColor
+            Dim bolPressed As Boolean = tmrRedraw.Enabled AndAlso ptRedraw.X = rowNum AndAlso ptRedraw.Y = intColumn
             p_PaintButton(g, bounds, p_CellText(source, rowNum), bolPressed)
         End Sub
 
         Private Sub dg_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles dg.MouseDown
             p_SetColumnIndex()
             Dim ht As DataGrid.HitTestInfo = dg.HitTest(New Point(e.X, e.Y))
-            If ht.Column = intColor And ht.Type = DataGrid.HitTestType.Cell Then
+            If ht.Column = intColumn And ht.Type = DataGrid.HitTestType.Cell Then
                 rectPaint = dg.GetCellBounds(ht.Row, ht.Column)
                 Dim cm As CurrencyManager = CType(dg.BindingContext(dg.DataSource, dg.DataMember), CurrencyManager)
                 Using g As Graphics = dg.CreateGraphics()
@@ -33,10 +33,10 @@ Partial Public Class DataGridButtonColumn
             End If
         End Sub
 
-        ''' <summary>intColor is the column's index in its table style, as the grid's hit tests count it.</summary>
+        ''' <summary>intColumn is the column's index in its table style, as the grid's hit tests count it.</summary>
         Private Sub p_SetColumnIndex()
             If Me.DataGridTableStyle Is Nothing Then Return
-            intColor = Me.DataGridTableStyle.GridColumnStyles.IndexOf(Me)
+            intColumn = Me.DataGridTableStyle.GridColumnStyles.IndexOf(Me)
         End Sub
 
         Private Function p_CellText(ByVal source As CurrencyManager, ByVal rowNum As Integer) As String

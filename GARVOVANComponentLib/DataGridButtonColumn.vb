@@ -57,7 +57,7 @@ Public Class DataGridButtonColumn
         Inherits System.Windows.Forms.DataGridTextBoxColumn
 
 
-        Dim intColor As Integer
+        Dim intColumn As Integer
         Private rectPaint As Rectangle = New Rectangle
         ''' <summary>
         ''' Field initializers run after the base constructor, so the base TextBox and its font
@@ -140,8 +140,8 @@ Public Class DataGridButtonColumn
 
             ' The column and the hit type must both match, so clicks on headers or outside the
             ' cells raise nothing.
-            If ht.Column = intColor And ht.Type = DataGrid.HitTestType.Cell Then
-                RaiseEvent Click(Me, New DataGridColumnClickArgs(ht.Row, intColor))
+            If ht.Column = intColumn And ht.Type = DataGrid.HitTestType.Cell Then
+                RaiseEvent Click(Me, New DataGridColumnClickArgs(ht.Row, intColumn))
             End If
 
         End Sub

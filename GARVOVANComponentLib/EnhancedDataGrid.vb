@@ -419,16 +419,16 @@ Public Class EnhancedDataGrid
         m_dvSource = Nothing
         RemoveHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
         If DataSource IsNot Nothing Then
-            Dim dv1 As DataView = Nothing
+            Dim dvSource As DataView = Nothing
             If TypeOf (Me.DataSource) Is DataTable Then
-                dv1 = CType(Me.DataSource, DataTable).DefaultView
+                dvSource = CType(Me.DataSource, DataTable).DefaultView
             ElseIf TypeOf (Me.DataSource) Is DataView Then
-                dv1 = CType(Me.DataSource, DataView)
+                dvSource = CType(Me.DataSource, DataView)
             End If
 
             AddHandler Me.RowHeaderClick, AddressOf EnhancedDataGrid_Click
-            AddHandler dv1.ListChanged, AddressOf OnListChanged
-            m_dvSource = dv1
+            AddHandler dvSource.ListChanged, AddressOf OnListChanged
+            m_dvSource = dvSource
             ' The grid must already sit in a parent control when DataSource is set, since the
             ' parent's BindingContext supplies the CurrencyManager.
             AddHandler Me.Parent.BindingContext.Item(Me.DataSource).PositionChanged, AddressOf p_GridPositionChanged
@@ -489,15 +489,15 @@ Public Class EnhancedDataGrid
 
         ' Only a DataTable source is accepted here. A DataView source makes this cast throw
         ' InvalidCastException.
-        Dim tableAuthors As DataTable = CType(Me.DataSource, DataTable)
+        Dim dtbSource As DataTable = CType(Me.DataSource, DataTable)
 
         ' Construct and add table style.
         Dim tableStyle As New DataGridTableStyle
         ' The style applies to the grid only while MappingName equals the bound table's name.
-        tableStyle.MappingName = tableAuthors.TableName
+        tableStyle.MappingName = dtbSource.TableName
 
         ' Construct and add the column styles.
-        For Each col As DataColumn In tableAuthors.Columns
+        For Each col As DataColumn In dtbSource.Columns
             Dim DataGridColumnStyle As Object
             Dim colType As String = col.DataType.ToString
             If col.DataType Is Type.GetType("System.Boolean") Then
@@ -535,7 +535,7 @@ Public Class EnhancedDataGrid
                         If col.ColumnName = DataTables.Item(index).TableName Then
                             ' DataColumn rejects a DataType change once the column holds data, so a
                             ' filled column keeps its type.
-                            If tableAuthors.Rows.Count = 0 Then col.DataType = Type.GetType("System.String")
+                            If dtbSource.Rows.Count = 0 Then col.DataType = Type.GetType("System.String")
                             With ComboBox
                                 .DropDownStyle = ComboBoxStyle.DropDownList
                                 .DataSource = DataTables.Item(index)
@@ -1232,7 +1232,7 @@ Public Class EnhancedDataGrid
         Dim mnuItemAll As MenuItem = cmnMnuItmUnhide.MenuItems.Add("ALL")
         AddHandler mnuItemAll.Click, AddressOf mnuItem_Click
         ' A MenuItem with the text "-" is drawn as a separator.
-        Dim mnuItemSaprator As MenuItem = cmnMnuItmUnhide.MenuItems.Add("-")
+        Dim mnuItemSeparator As MenuItem = cmnMnuItmUnhide.MenuItems.Add("-")
 
         ' Enumerate thru the column styles collection and add the hidden 
         ' item into the 2nd level context menu. Then assign an event

@@ -300,7 +300,7 @@ Public Class EnhancedDataGridTableStyle
 
         combo.Size = col.DataGridSize
         combo.DGSource = btn.DataSource
-        combo.m_Maximized = col.Maximixed
+        combo.m_Maximized = col.Maximized
         combo.m_EmptyWhenLoad = col.EmptyWhenLoad
         combo.m_DataObject = col.DataObject
         combo.m_strOriginalCmdTxt = col.m_strOriginalCmdTxt
@@ -370,7 +370,7 @@ Public Class EnhancedDataGridTableStyle
         combo.m_strMainForm = col.MainForm
 
         combo.DGSource = CType(btn.DataSource, DataTable)
-        combo.m_Maximized = col.Maximixed
+        combo.m_Maximized = col.Maximized
         combo.m_EmptyWhenLoad = col.EmptyWhenLoad
         combo.m_DataObject = col.DataObject
         combo.m_strOriginalCmdTxt = col.m_strOriginalCmdTxt
@@ -456,7 +456,7 @@ Public Class EnhancedDataGridTextColumn
     Public SearchIndex As Integer
     Public ReturnColumnIndex As Integer
     Friend isNumCol As Boolean
-    Friend Maximixed As Boolean
+    Friend Maximized As Boolean
 
     Public EmptyWhenLoad As Boolean
     Public DataObject As SqlCommand

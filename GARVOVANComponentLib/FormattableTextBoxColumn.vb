@@ -14,10 +14,10 @@ Public Class FormattableTextBoxColumn
         ' When AutoRowColor is off, each row is painted with the colour the grid returns for
         ' that row, and text uses the grid's ForeColor. Otherwise the grid's brushes are used
         ' unchanged.
-        Dim bolOwnBrushes As Boolean = Not CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor, Boolean)
+        Dim bolOwnBrushes As Boolean = Not CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).AutoRowColor
         If bolOwnBrushes Then
-            backBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).RowColor(rowNum), Color))
-            foreBrush = New SolidBrush(CType(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid), DataGrid).ForeColor)
+            backBrush = New SolidBrush(CType(Me.DataGridTableStyle.DataGrid, EnhancedDataGrid).RowColor(rowNum))
+            foreBrush = New SolidBrush(Me.DataGridTableStyle.DataGrid.ForeColor)
         End If
 
         MyBase.Paint(g, bounds, source, rowNum, backBrush, foreBrush, alignToRight)

@@ -103,7 +103,7 @@ Public Class frmDataGrid
         Dim ts As DataGridTableStyle
         Dim dtb As DataTable
         Dim dtc As DataGridColumnStyle
-        Dim type1 As Type
+        Dim typColumn As Type
         Dim strColumnName As String
         Dim dgtb As DataGridTextBox
 
@@ -130,8 +130,8 @@ Public Class frmDataGrid
         ' there are names.
         For i = 0 To UBound(strSplitName)
             strColumnName = dtb.Columns(i).ColumnName.Trim
-            type1 = dtb.Columns(strColumnName).DataType
-            If type1 Is GetType(System.Boolean) Then
+            typColumn = dtb.Columns(strColumnName).DataType
+            If typColumn Is GetType(System.Boolean) Then
                 dtc = New DataGridBoolColumn
                 dtc.MappingName = strColumnName
                 dtc.HeaderText = strSplitName(i).Trim
@@ -155,9 +155,9 @@ Public Class frmDataGrid
                 ' boxes; clicks and keys inside a cell then pick the row as on the grid.
                 AddHandler dgtb.MouseDown, AddressOf p_TextBoxMouseDown
                 AddHandler dgtb.KeyDown, AddressOf dg_KeyDown
-                If type1 Is GetType(System.DateTime) Then
+                If typColumn Is GetType(System.DateTime) Then
                     CType(dtc, DataGridTextBoxColumn).Format = "dd-MMM-yyyy"
-                ElseIf type1 Is GetType(System.Decimal) Then
+                ElseIf typColumn Is GetType(System.Decimal) Then
                     If Not (ddtb Is Nothing) Then
                         ' Decimal places follow the owner button; values other than Two, Three or
                         ' Four leave Format empty. Grouping uses the culture's group size, so
@@ -800,7 +800,7 @@ Public Class frmDataGrid
     Private Sub cmbFilterBy_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbFilterBy.SelectedIndexChanged
         Try
             Dim strSelectedValue As String
-            Dim type1 As Type
+            Dim typColumn As Type
             strSelectedValue = cmbFilterBy.SelectedValue.ToString
 
             ' While p_FillCombo sets DataSource before ValueMember, SelectedValue is the bound
@@ -809,25 +809,25 @@ Public Class frmDataGrid
                 Exit Sub
             End If
 
-            type1 = CType(dg.DataSource, DataTable).Columns(strSelectedValue).DataType
-            If type1 Is GetType(System.Boolean) Then
+            typColumn = CType(dg.DataSource, DataTable).Columns(strSelectedValue).DataType
+            If typColumn Is GetType(System.Boolean) Then
                 txtFilter.Visible = False
                 dtpFilter.Visible = False
                 rdbTrue.Visible = True
                 rdbFalse.Visible = True
                 rdbTrue.Focus()
             Else
-                If type1 Is GetType(System.DateTime) Then
+                If typColumn Is GetType(System.DateTime) Then
                     txtFilter.Visible = False
                     dtpFilter.Visible = True
                     dtpFilter.Focus()
-                ElseIf type1 Is GetType(System.String) Then
+                ElseIf typColumn Is GetType(System.String) Then
                     m_bolIsNumber = False
                     txtFilter.Visible = True
                     dtpFilter.Visible = False
                     txtFilter.Text = String.Empty
                     txtFilter.Focus()
-                ElseIf type1 Is GetType(System.Decimal) Then
+                ElseIf typColumn Is GetType(System.Decimal) Then
                     m_bolIsNumber = True
                     txtFilter.Visible = True
                     dtpFilter.Visible = False
