@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Diagnostics;
 using System.ComponentModel;
-using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace GARVOVAN.ComponentLib
@@ -14,7 +13,6 @@ namespace GARVOVAN.ComponentLib
     {
         public delegate void NotFoundedEventHandler(string NotFoundedText);
         public event NotFoundedEventHandler NotFounded;
-        private IComponentLib.CurrentRowViewChangedEventHandler CurrentRowViewChangedEvent;
         private bool m_bolDoIt = false;
 
         #region Properties
@@ -109,19 +107,7 @@ namespace GARVOVAN.ComponentLib
         #endregion
 
         #region Event Bubbling
-        public event IComponentLib.CurrentRowViewChangedEventHandler CurrentRowViewChanged
-        {
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            add
-            {
-                CurrentRowViewChangedEvent = (IComponentLib.CurrentRowViewChangedEventHandler)System.Delegate.Combine(CurrentRowViewChangedEvent, value);
-            }
-            [MethodImpl(MethodImplOptions.Synchronized)]
-            remove
-            {
-                CurrentRowViewChangedEvent = (IComponentLib.CurrentRowViewChangedEventHandler)System.Delegate.Remove(CurrentRowViewChangedEvent, value);
-            }
-        }
+        public event IComponentLib.CurrentRowViewChangedEventHandler CurrentRowViewChanged;
         #endregion
 
         /// <summary>
@@ -191,7 +177,7 @@ namespace GARVOVAN.ComponentLib
                         // The flag is cleared while Text is set below, because that assignment
                         // raises TextChanged again and would otherwise recurse into this block.
                         m_bolDoIt = false;
-                        if (Operators.CompareString(DisplayMember, string.Empty, false) == 0)
+                        if (DisplayMember == string.Empty)
                         {
                             Text = Items[i].ToString();
                             // The typed part stays unselected and the completed tail is selected,
@@ -201,22 +187,12 @@ namespace GARVOVAN.ComponentLib
                         }
                         else
                         {
-                            bool[] argbytesAreCopied = new bool[] { true };
-                            object[] argArguments = new object[] { DisplayMember };
                             // When DisplayMember is set, the item's display value is read through
                             // its late-bound "item" member, keyed by the DisplayMember name.
-                            object objectValue = RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(Items[i], null, "item", argArguments, null, null, argbytesAreCopied));
-                            // The late-bound call may write back its by-reference argument, so
-                            // DisplayMember is reassigned from it.
-                            if (argbytesAreCopied[0])
-                                DisplayMember = (string)Conversions.ChangeType(RuntimeHelpers.GetObjectValue(argArguments[0]), typeof(string));
+                            object objectValue = NewLateBinding.LateGet(Items[i], null, "item", new object[] { DisplayMember }, null, null, null);
                             Text = Conversions.ToString(objectValue);
                             intIndx = intLength;
-                            argbytesAreCopied = new bool[] { true };
-                            object[] argArguments1 = new object[] { DisplayMember };
-                            object Expression = NewLateBinding.LateGet(NewLateBinding.LateGet(Items[i], null, "item", argArguments1, null, null, argbytesAreCopied), null, "Length", new object[] { }, null, null, null);
-                            if (argbytesAreCopied[0])
-                                DisplayMember = (string)Conversions.ChangeType(RuntimeHelpers.GetObjectValue(argArguments1[0]), typeof(string));
+                            object Expression = NewLateBinding.LateGet(NewLateBinding.LateGet(Items[i], null, "item", new object[] { DisplayMember }, null, null, null), null, "Length", new object[] { }, null, null, null);
                             // Selection length is the display string's length minus the typed
                             // length, for example 7 - 3 = 4 characters.
                             Select(intIndx, Conversions.ToInteger(Operators.SubtractObject(Expression, intLength)));
@@ -228,14 +204,12 @@ namespace GARVOVAN.ComponentLib
                 }
                 base.OnTextChanged(e);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                // Exceptions thrown during auto-fill are recorded and then cleared, so a failed
-                // completion leaves the typed text as it is and does not propagate. Auto-fill stays
-                // on for the next keystroke.
-                ProjectData.SetProjectError(ex);
+                // Exceptions thrown during auto-fill are swallowed, so a failed completion leaves
+                // the typed text as it is and does not propagate. Auto-fill stays on for the next
+                // keystroke.
                 m_bolDoIt = true;
-                ProjectData.ClearProjectError();
             }
         }
         #endregion
@@ -267,13 +241,13 @@ namespace GARVOVAN.ComponentLib
             {
                 if (m_EmptyStringEnable)
                 {
-                    if (Operators.CompareString(Text.Trim(), string.Empty, false) != 0)
+                    if (Text.Trim() != string.Empty)
                     {
                         if (FindString(Text) == -1)
                             BeginInvoke(new Func<bool>(Focus));
                     }
                 }
-                else if (Operators.CompareString(Text.Trim(), string.Empty, false) == 0)
+                else if (Text.Trim() == string.Empty)
                     BeginInvoke(new Func<bool>(Focus));
                 else if (FindString(Text) == -1)
                     BeginInvoke(new Func<bool>(Focus));

@@ -1,12 +1,7 @@
 using System;
-using System.CodeDom.Compiler;
-using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
-using System.Runtime.CompilerServices;
 
 namespace GARVOVAN.ComponentLib
 {
@@ -24,20 +19,14 @@ namespace GARVOVAN.ComponentLib
             Normal = 1
         }
         private enumFormatType m_FormatType;
-        /// <summary>
-        /// Weak references, so listed controls can still be garbage collected.
-        /// </summary>
-        private static List<WeakReference> __ENCList = new List<WeakReference>();
         public EnhancedDateTimePicker()
         {
             GotFocus += EnhancedDateTimePicker_GotFocus;
             CloseUp += new EventHandler(EnhancedDateTimePicker_CloseUp);
-            lock (__ENCList)
-                __ENCList.Add(new WeakReference(this));
             m_EnterForTab = true;
             m_DisableEdit = false;
             // Until focus or a close-up sets it, the value to restore is today's date.
-            m_dtmLast = DateAndTime.Today.Date;
+            m_dtmLast = DateTime.Today;
         }
 
         public event IComponentLib.CurrentRowViewChangedEventHandler CurrentRowViewChanged;
@@ -113,11 +102,7 @@ namespace GARVOVAN.ComponentLib
                     base.OnKeyDown(e);
             }
             catch (Exception ex) {
-                // Records the error for Err in the Visual Basic runtime, then throws it again so
-                // callers still see it.
-                ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                throw ex1;
+                throw ex;
             }
         }
 
@@ -135,9 +120,7 @@ namespace GARVOVAN.ComponentLib
                     base.OnKeyPress(e);
             }
             catch (Exception ex) {
-                ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                throw ex1;
+                throw ex;
             }
         }
         /// <summary>
@@ -151,9 +134,7 @@ namespace GARVOVAN.ComponentLib
                     m_dtmLast = Value.Date;
             }
             catch (Exception ex) {
-                ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                throw ex1;
+                throw ex;
             }
         }
 
@@ -172,9 +153,7 @@ namespace GARVOVAN.ComponentLib
                     m_dtmLast = Value.Date;
             }
             catch (Exception ex) {
-                ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                throw ex1;
+                throw ex;
             }
         }
         protected override void OnCreateControl()
@@ -189,9 +168,7 @@ namespace GARVOVAN.ComponentLib
                 }
             }
             catch (Exception ex) {
-                ProjectData.SetProjectError(ex);
-                Exception ex1 = ex;
-                throw ex1;
+                throw ex;
             }
         }
     }

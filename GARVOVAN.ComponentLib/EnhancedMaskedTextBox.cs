@@ -2,8 +2,6 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace GARVOVAN.ComponentLib
 {
@@ -43,15 +41,12 @@ namespace GARVOVAN.ComponentLib
             // This records the back colour the control starts with.
             m_Def_Color = this.BackColor;
             tltMultiMaskedTextBox = new ToolTip();
-            {
-                var withBlock = tltMultiMaskedTextBox;
-                withBlock.Active = true;
-                withBlock.AutomaticDelay = 500;
-                withBlock.AutoPopDelay = 5000; // Automatically hide ToolTip after 5 seconds
-                withBlock.InitialDelay = 500;
-                withBlock.ReshowDelay = 100;
-                withBlock.ShowAlways = false;
-            }
+            tltMultiMaskedTextBox.Active = true;
+            tltMultiMaskedTextBox.AutomaticDelay = 500;
+            tltMultiMaskedTextBox.AutoPopDelay = 5000; // Automatically hide ToolTip after 5 seconds
+            tltMultiMaskedTextBox.InitialDelay = 500;
+            tltMultiMaskedTextBox.ReshowDelay = 100;
+            tltMultiMaskedTextBox.ShowAlways = false;
         }
 
         public bool get_EnterForTab() => m_EnterForTab;
@@ -112,16 +107,14 @@ namespace GARVOVAN.ComponentLib
             try
             {
                 Focus();
-                var withBlock = this;
                 // Selecting the whole text on focus lets typing replace the previous value. Text
                 // is captured at focus time so it can later be compared with the edited value.
-                withBlock.SelectionStart = 0;
-                withBlock.SelectionLength = withBlock.Text.Length;
+                SelectionStart = 0;
+                SelectionLength = Text.Length;
                 m_strLast = Text;
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }
@@ -147,7 +140,6 @@ namespace GARVOVAN.ComponentLib
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }
@@ -160,19 +152,18 @@ namespace GARVOVAN.ComponentLib
                 {
                     // The custom hint takes priority. The Ctrl+Enter hint is shown only on
                     // multiline, editable boxes that have no hint text of their own.
-                    if (Operators.CompareString(m_strToolTipText, string.Empty, false) != 0)
+                    if (!string.IsNullOrEmpty(m_strToolTipText))
                         tltMultiMaskedTextBox.SetToolTip(this, m_strToolTipText);
                     else
                     {
                         tltMultiMaskedTextBox.SetToolTip(this, "Ctrl+Enter = New Line");
                     }
                 }
-                else if (Operators.CompareString(m_strToolTipText, string.Empty, false) != 0)
+                else if (!string.IsNullOrEmpty(m_strToolTipText))
                     tltMultiMaskedTextBox.SetToolTip(this, m_strToolTipText);
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }
@@ -187,7 +178,6 @@ namespace GARVOVAN.ComponentLib
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }
@@ -205,7 +195,7 @@ namespace GARVOVAN.ComponentLib
                     if (modKeysValidation.IsValidKeyForDisableEdit(e.KeyChar))
                         SendKeys.Send("{TAB}");
                 }
-                else if (m_EnterForTab && e.KeyChar == Strings.ChrW(13))
+                else if (m_EnterForTab && e.KeyChar == '\r')
                 {
                     e.Handled = true;
                     SendKeys.Send("{TAB}");
@@ -215,7 +205,6 @@ namespace GARVOVAN.ComponentLib
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }
@@ -238,7 +227,6 @@ namespace GARVOVAN.ComponentLib
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
                 throw ex;
             }
         }

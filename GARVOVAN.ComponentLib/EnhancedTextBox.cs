@@ -58,13 +58,12 @@ namespace GARVOVAN.ComponentLib
 			m_Def_Color = this.BackColor;
 
 			tltMultiTextBox = new System.Windows.Forms.ToolTip();
-			System.Windows.Forms.ToolTip withBlock = tltMultiTextBox;
-			withBlock.Active = true;
-			withBlock.AutomaticDelay = 500;
-			withBlock.AutoPopDelay = 5000;
-			withBlock.InitialDelay = 500;
-			withBlock.ReshowDelay = 100;
-			withBlock.ShowAlways = false;
+			tltMultiTextBox.Active = true;
+			tltMultiTextBox.AutomaticDelay = 500;
+			tltMultiTextBox.AutoPopDelay = 5000;
+			tltMultiTextBox.InitialDelay = 500;
+			tltMultiTextBox.ReshowDelay = 100;
+			tltMultiTextBox.ShowAlways = false;
 		}
 #endregion
 
@@ -115,7 +114,7 @@ namespace GARVOVAN.ComponentLib
 				// 1234.5 at two places shows as 1,234.50 in a culture using those separators.
 				if (Type == enumTextType.Number) {
 					if (!Information.IsNumeric(value)) {
-						value = Conversions.ToString(0);
+						value = "0";
 					}
 					if (m_bolDecimalSeparator) {
 						value = Strings.FormatNumber(Conversions.ToDouble(value), (int) m_ByteNumberOfDecimalPlaces);
@@ -155,7 +154,7 @@ namespace GARVOVAN.ComponentLib
 						TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
 						// Changing Type wipes the current text: Number starts at 0 and every other
 						// type starts empty, so set Type before setting Text.
-						base.Text = Conversions.ToString(0);
+						base.Text = "0";
 						MaxLength = 50;
 						break;
 					case enumTextType.ID:
@@ -214,9 +213,8 @@ namespace GARVOVAN.ComponentLib
 					SelectAll();
 				}
 
-				var withBlock = this;
-				withBlock.SelectionStart = 0;
-				withBlock.SelectionLength = withBlock.Text.Length;
+				SelectionStart = 0;
+				SelectionLength = Text.Length;
 
 				m_strLast = base.Text;
 			} catch(Exception ex) {
@@ -229,9 +227,9 @@ namespace GARVOVAN.ComponentLib
 			try {
 				if (m_Type == enumTextType.Number) {
 					if (!Information.IsNumeric(base.Text))
-						base.Text = Conversions.ToString(0);
+						base.Text = "0";
 					if (m_bolDecimalSeparator)
-						base.Text = System.Convert.ToString(Strings.FormatNumber(Conversions.ToDouble(base.Text), (int) m_ByteNumberOfDecimalPlaces));
+						base.Text = Strings.FormatNumber(Conversions.ToDouble(base.Text), (int) m_ByteNumberOfDecimalPlaces);
 				}
 				m_bolSelectAll = false;
 			} catch(Exception ex) {
@@ -287,7 +285,7 @@ namespace GARVOVAN.ComponentLib
 		{
 			try {
 				if (Type == enumTextType.Number && ! Information.IsNumeric(this.Text.Trim())) {
-					this.Text = Conversions.ToString(0);
+					this.Text = "0";
 				}
 			} catch(Exception ex) {
 				throw ex;

@@ -175,37 +175,37 @@ namespace GARVOVAN.ComponentLib
 			StreamWriter objStream;
 			// The path is joined to the date with no separator, so the "Log Path" setting must
 			// already end with one.
-			StringBuilder s1 = new StringBuilder(strPath);
-			StringBuilder s2 = new StringBuilder(DateTime.Now.Date.Day.ToString());
-			StringBuilder s3 = new StringBuilder(DateTime.Now.Date.Month.ToString());
+			StringBuilder sbFilePath = new StringBuilder(strPath);
+			StringBuilder sbDay = new StringBuilder(DateTime.Now.Date.Day.ToString());
+			StringBuilder sbMonth = new StringBuilder(DateTime.Now.Date.Month.ToString());
 			// Keeps only the last two digits of the year, so names carry no century.
-			StringBuilder s4 = new StringBuilder(DateTime.Now.Date.Year.ToString().Substring(2, 2));
-			StringBuilder s5 = new StringBuilder("");
-			StringBuilder s6 = new StringBuilder("");
+			StringBuilder sbYear = new StringBuilder(DateTime.Now.Date.Year.ToString().Substring(2, 2));
+			StringBuilder sbEntry = new StringBuilder("");
+			StringBuilder sbDetail = new StringBuilder("");
 
 			// Year, month and day are appended in that order so the log names sort by date, e.g.
 			// day 5, month 3 becomes "…0305.log" after the year.
-			if (s2.Length != 2) s2.Insert(0, "0");
-			if (s3.Length != 2) s3.Insert(0, "0");
-			s1.Append(s4.ToString());
-			s1.Append(s3.ToString());
-			s1.Append(s2.ToString());
-			s1.Append(".log");
+			if (sbDay.Length != 2) sbDay.Insert(0, "0");
+			if (sbMonth.Length != 2) sbMonth.Insert(0, "0");
+			sbFilePath.Append(sbYear.ToString());
+			sbFilePath.Append(sbMonth.ToString());
+			sbFilePath.Append(sbDay.ToString());
+			sbFilePath.Append(".log");
 			// Opens in append mode, so several reports on one day go into the same file.
-			objStream = new StreamWriter(s1.ToString(), true);
+			objStream = new StreamWriter(sbFilePath.ToString(), true);
 
-			s5.Append("----------");
-			s5.Append(DateTime.Now.ToLocalTime().ToString());
-			s5.Append("----------");
-			s5.Append("\r\n");
-			s6.Append(this.txtExceptionDetail.Text);
-			s5.Append(s6.ToString());
-			s5.Append("\r\n");
-			objStream.WriteLine(s5.ToString());
+			sbEntry.Append("----------");
+			sbEntry.Append(DateTime.Now.ToLocalTime().ToString());
+			sbEntry.Append("----------");
+			sbEntry.Append("\r\n");
+			sbDetail.Append(this.txtExceptionDetail.Text);
+			sbEntry.Append(sbDetail.ToString());
+			sbEntry.Append("\r\n");
+			objStream.WriteLine(sbEntry.ToString());
 			objStream.Close();
 			objStream = null;
 
-			Notification.ShowMessage("Log file has been saved into " + s1 + "\r\nPlease send this report to Dorleno.\r\nWe will treat this report as confidential and anonymous.");
+			Notification.ShowMessage("Log file has been saved into " + sbFilePath + "\r\nPlease send this report to Dorleno.\r\nWe will treat this report as confidential and anonymous.");
 			// Setting DialogResult closes the dialog once the report is written.
 			this.DialogResult = DialogResult.OK;
 		}
