@@ -2,103 +2,103 @@ namespace EASendMail {
 internal sealed class NativeCrypto
 {
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr PFXImportCertStore(ref NativeCrypto.PfxBlob p0, System.IntPtr password, uint p2);
+  public static extern System.IntPtr PFXImportCertStore(ref NativeCrypto.PfxBlob pPFX, System.IntPtr password, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CertCloseStore(System.IntPtr p0, uint p1);
+  public static extern bool CertCloseStore(System.IntPtr hCertStore, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertCreateCertificateContext(uint p0, System.IntPtr p1, uint p2);
+  public static extern System.IntPtr CertCreateCertificateContext(uint dwCertEncodingType, System.IntPtr pbCertEncoded, uint cbCertEncoded);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertFindCertificateInStore(System.IntPtr p0, uint p1, uint p2, uint p3, System.IntPtr p4, System.IntPtr p5);
+  public static extern System.IntPtr CertFindCertificateInStore(System.IntPtr hCertStore, uint dwCertEncodingType, uint dwFindFlags, uint dwFindType, System.IntPtr pvFindPara, System.IntPtr pPrevCertContext);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertFindCertificateInStore(System.IntPtr p0, uint p1, uint p2, uint p3, NativeCrypto.PfxBlob p4, System.IntPtr p5);
+  public static extern System.IntPtr CertFindCertificateInStore(System.IntPtr hCertStore, uint dwCertEncodingType, uint dwFindFlags, uint dwFindType, NativeCrypto.PfxBlob pvFindPara, System.IntPtr pPrevCertContext);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertFindChainInStore(System.IntPtr p0, uint p1, uint p2, uint p3, System.IntPtr p4, System.IntPtr p5);
+  public static extern System.IntPtr CertFindChainInStore(System.IntPtr hCertStore, uint dwCertEncodingType, uint dwFindFlags, uint dwFindType, System.IntPtr pvFindPara, System.IntPtr pPrevChainContext);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CertCompareCertificate(uint p0, System.IntPtr p1, System.IntPtr p2);
+  public static extern bool CertCompareCertificate(uint dwCertEncodingType, System.IntPtr pCertId1, System.IntPtr pCertId2);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CertFreeCertificateContext(System.IntPtr p0);
+  public static extern bool CertFreeCertificateContext(System.IntPtr pCertContext);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertDuplicateCertificateContext(System.IntPtr p0);
+  public static extern System.IntPtr CertDuplicateCertificateContext(System.IntPtr pCertContext);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertDuplicateStore(System.IntPtr p0);
+  public static extern System.IntPtr CertDuplicateStore(System.IntPtr hCertStore);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertOpenStore(System.IntPtr p0, uint p1, System.IntPtr p2, uint p3, System.IntPtr p4);
+  public static extern System.IntPtr CertOpenStore(System.IntPtr lpszStoreProvider, uint dwEncodingType, System.IntPtr hCryptProv, uint dwFlags, System.IntPtr pvPara);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CertGetCertificateContextProperty(System.IntPtr p0, uint p1, System.IntPtr p2, ref uint p3);
+  public static extern bool CertGetCertificateContextProperty(System.IntPtr pCertContext, uint dwPropId, System.IntPtr pvData, ref uint pcbData);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Unicode, SetLastError = true)]
-  public static extern System.IntPtr CertOpenSystemStoreW(System.IntPtr p0, System.IntPtr p1);
+  public static extern System.IntPtr CertOpenSystemStoreW(System.IntPtr hProv, System.IntPtr szSubsystemProtocol);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern System.IntPtr CertGetIssuerCertificateFromStore(System.IntPtr p0, System.IntPtr p1, System.IntPtr p2, ref uint p3);
+  public static extern System.IntPtr CertGetIssuerCertificateFromStore(System.IntPtr hCertStore, System.IntPtr pSubjectContext, System.IntPtr pPrevIssuerContext, ref uint pdwFlags);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptSignMessage(ref NativeCrypto.SignMessagePara p0, bool p1, uint p2, System.IntPtr[] p3, uint[] p4, System.IntPtr p5, ref uint p6);
+  public static extern bool CryptSignMessage(ref NativeCrypto.SignMessagePara pSignPara, bool fDetachedSignature, uint cToBeSigned, System.IntPtr[] rgpbToBeSigned, uint[] rgcbToBeSigned, System.IntPtr pbSignedBlob, ref uint pcbSignedBlob);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptEncryptMessage(ref NativeCrypto.EncryptMessagePara p0, uint p1, System.IntPtr[] p2, System.IntPtr p3, uint p4, System.IntPtr p5, ref uint p6);
+  public static extern bool CryptEncryptMessage(ref NativeCrypto.EncryptMessagePara pEncryptPara, uint cRecipientCert, System.IntPtr[] rgpRecipientCert, System.IntPtr pbToBeEncrypted, uint cbToBeEncrypted, System.IntPtr pbEncryptedBlob, ref uint pcbEncryptedBlob);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptAcquireCertificatePrivateKey(System.IntPtr p0, uint p1, System.IntPtr p2, ref System.IntPtr p3, ref uint p4, System.IntPtr p5);
+  public static extern bool CryptAcquireCertificatePrivateKey(System.IntPtr pCert, uint dwFlags, System.IntPtr pvParameters, ref System.IntPtr phCryptProvOrNCryptKey, ref uint pdwKeySpec, System.IntPtr pfCallerFreeProvOrNCryptKey);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptEncodeObject(uint p0, System.IntPtr p1, System.IntPtr p2, System.IntPtr p3, ref uint p4);
+  public static extern bool CryptEncodeObject(uint dwCertEncodingType, System.IntPtr lpszStructType, System.IntPtr pvStructInfo, System.IntPtr pbEncoded, ref uint pcbEncoded);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptDecodeObject(uint p0, System.IntPtr p1, System.IntPtr p2, uint p3, uint p4, System.IntPtr p5, ref uint p6);
+  public static extern bool CryptDecodeObject(uint dwCertEncodingType, System.IntPtr lpszStructType, System.IntPtr pbEncoded, uint cbEncoded, uint dwFlags, System.IntPtr pvStructInfo, ref uint pcbStructInfo);
 
   [System.Runtime.InteropServices.DllImport("crypt32.dll", EntryPoint = "CertNameToStrW", CharSet = System.Runtime.InteropServices.CharSet.Unicode, SetLastError = true)]
-  public static extern uint CertNameToStrW(uint p0, System.IntPtr p1, uint p2, System.IntPtr p3, uint p4);
+  public static extern uint CertNameToStrW(uint dwCertEncodingType, System.IntPtr pName, uint dwStrType, System.IntPtr psz, uint csz);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Ansi, SetLastError = true)]
-  public static extern bool CryptAcquireContextA(ref System.IntPtr p0, string p1, string p2, uint p3, uint p4);
+  public static extern bool CryptAcquireContextA(ref System.IntPtr phProv, string szContainer, string szProvider, uint dwProvType, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Unicode, SetLastError = true)]
-  public static extern bool CryptAcquireContextW(ref System.IntPtr p0, System.IntPtr p1, System.IntPtr p2, uint p3, uint p4);
+  public static extern bool CryptAcquireContextW(ref System.IntPtr phProv, System.IntPtr szContainer, System.IntPtr szProvider, uint dwProvType, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptReleaseContext(System.IntPtr p0, uint p1);
+  public static extern bool CryptReleaseContext(System.IntPtr hProv, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptCreateHash(System.IntPtr p0, uint p1, System.IntPtr p2, uint p3, ref System.IntPtr p4);
+  public static extern bool CryptCreateHash(System.IntPtr hProv, uint Algid, System.IntPtr hKey, uint dwFlags, ref System.IntPtr phHash);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptHashData(System.IntPtr p0, System.IntPtr p1, uint p2, uint p3);
+  public static extern bool CryptHashData(System.IntPtr hHash, System.IntPtr pbData, uint dwDataLen, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptHashData(System.IntPtr p0, byte[] p1, uint p2, uint p3);
+  public static extern bool CryptHashData(System.IntPtr hHash, byte[] pbData, uint dwDataLen, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptSignHash(System.IntPtr p0, uint p1, System.IntPtr p2, uint p3, System.IntPtr p4, ref uint p5);
+  public static extern bool CryptSignHash(System.IntPtr hHash, uint dwKeySpec, System.IntPtr szDescription, uint dwFlags, System.IntPtr pbSignature, ref uint pdwSigLen);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptDestroyHash(System.IntPtr p0);
+  public static extern bool CryptDestroyHash(System.IntPtr hHash);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptGetHashParam(System.IntPtr p0, uint p1, byte[] p2, ref uint p3, uint p4);
+  public static extern bool CryptGetHashParam(System.IntPtr hHash, uint dwParam, byte[] pbData, ref uint pdwDataLen, uint dwFlags);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptDestroyKey(System.UIntPtr p0);
+  public static extern bool CryptDestroyKey(System.UIntPtr hKey);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptImportKey(System.IntPtr p0, byte[] p1, uint p2, System.UIntPtr p3, uint p4, ref System.UIntPtr p5);
+  public static extern bool CryptImportKey(System.IntPtr hProv, byte[] pbData, uint dwDataLen, System.UIntPtr hPubKey, uint dwFlags, ref System.UIntPtr phKey);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptGetUserKey(System.IntPtr p0, uint p1, ref System.UIntPtr p2);
+  public static extern bool CryptGetUserKey(System.IntPtr hProv, uint dwKeySpec, ref System.UIntPtr phUserKey);
 
   [System.Runtime.InteropServices.DllImport("advapi32.dll", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptExportKey(System.UIntPtr p0, System.UIntPtr p1, uint p2, uint p3, [System.Runtime.InteropServices.In, System.Runtime.InteropServices.Out] byte[] p4, ref uint p5);
+  public static extern bool CryptExportKey(System.UIntPtr hKey, System.UIntPtr hExpKey, uint dwBlobType, uint dwFlags, [System.Runtime.InteropServices.In, System.Runtime.InteropServices.Out] byte[] pbData, ref uint pdwDataLen);
 
 
   /// <summary>
@@ -106,7 +106,7 @@ internal sealed class NativeCrypto
   /// parameters instead of pointers.
   /// </summary>
   [System.Runtime.InteropServices.DllImport("advapi32.dll", EntryPoint = "CryptAcquireContextW", CharSet = System.Runtime.InteropServices.CharSet.Auto, SetLastError = true)]
-  public static extern bool CryptAcquireContextW2(ref System.IntPtr p0, string p1, string p2, uint p3, uint p4);
+  public static extern bool CryptAcquireContextW2(ref System.IntPtr phProv, string szContainer, string szProvider, uint dwProvType, uint dwFlags);
 
   /// <summary>
   /// These are read-only fields rather than constants, so they are read at run time and not copied
@@ -165,22 +165,22 @@ internal sealed class NativeCrypto
   public struct SignMessagePara
   {
     public uint CbSize;
-    public uint Flags;
+    public uint MsgEncodingType;
     public System.IntPtr SigningCertificate;
     public NativeCrypto.AlgorithmIdentifier HashAlgorithm;
-    public System.IntPtr Reserved;
+    public System.IntPtr HashAuxInfo;
     public uint CertCount;
     public System.IntPtr Certificates;
-    public uint Reserved2;
+    public uint CrlCount;
+    public System.IntPtr Crls;
+    public uint AuthAttrCount;
     public System.IntPtr AuthAttributes;
-    public uint DetachedFlag;
+    public uint UnauthAttrCount;
     public System.IntPtr UnauthAttributes;
-    public uint Padding;
-    public System.IntPtr Extra;
-    public uint Extra2;
-    public uint Flags2;
-    public NativeCrypto.AlgorithmIdentifier InnerContent;
-    public System.IntPtr Extra3;
+    public uint Flags;
+    public uint InnerContentType;
+    public NativeCrypto.AlgorithmIdentifier HashEncryptionAlgorithm;
+    public System.IntPtr HashEncryptionAuxInfo;
   }
 
   public struct PfxBlob
@@ -195,12 +195,12 @@ internal sealed class NativeCrypto
   public struct EncryptMessagePara
   {
     public uint CbSize;
-    public uint Flags;
-    public System.IntPtr Recipient;
+    public uint MsgEncodingType;
+    public System.IntPtr Provider;
     public NativeCrypto.AlgorithmIdentifier ContentAlgorithm;
-    public System.IntPtr Extra;
-    public uint Flags2;
-    public uint Flags3;
+    public System.IntPtr EncryptionAuxInfo;
+    public uint Flags;
+    public uint InnerContentType;
   }
 
   public struct CertInfo
@@ -465,22 +465,22 @@ internal sealed class NativeCrypto
     para.CbSize = (uint)System.Runtime.InteropServices.Marshal.SizeOf(typeof(NativeCrypto.EncryptMessagePara));
     // Both encoding types are combined because the message is PKCS #7 content carrying X.509
     // certificates.
-    para.Flags = Pkcs7AsnEncoding | X509AsnEncoding;
+    para.MsgEncodingType = Pkcs7AsnEncoding | X509AsnEncoding;
     // The acquired provider handle goes into this field. It is released only after both encrypt
     // calls have finished.
-    para.Recipient = provider;
+    para.Provider = provider;
     para.ContentAlgorithm.ObjectId = algorithmOid;
     para.ContentAlgorithm.Parameters.Size = 0;
     para.ContentAlgorithm.Parameters.Data = System.IntPtr.Zero;
-    para.Flags2 = 0;
-    para.Flags3 = 0;
-    para.Extra = System.IntPtr.Zero;
+    para.Flags = 0;
+    para.InnerContentType = 0;
+    para.EncryptionAuxInfo = System.IntPtr.Zero;
     System.IntPtr input = System.Runtime.InteropServices.Marshal.AllocHGlobal(data.Length);
     System.Runtime.InteropServices.Marshal.Copy(data, 0, input, data.Length);
     uint inputLength = (uint)data.Length;
     uint outputLength = 0;
     // This is a size query: the output pointer is null, so only outputLength is filled. The call
-    // at 439 then encrypts into a buffer of that size.
+    // below then encrypts into a buffer of that size.
     ok = CryptEncryptMessage(ref para, (uint)recipients.Length, recipients, input, inputLength, System.IntPtr.Zero, ref outputLength);
     if (!ok)
     {
@@ -518,12 +518,11 @@ internal sealed class NativeCrypto
       throw new System.NullReferenceException("Invalid certificate context!");
     }
 
-    NativeCrypto.SignMessagePara para;
-    para = default(NativeCrypto.SignMessagePara);
+    NativeCrypto.SignMessagePara para = default(NativeCrypto.SignMessagePara);
     // CbSize uses the marshalled size, so adding, removing or reordering fields in SignMessagePara
     // changes what the native call sees.
     para.CbSize = (uint)System.Runtime.InteropServices.Marshal.SizeOf(typeof(NativeCrypto.SignMessagePara));
-    para.Flags = Pkcs7AsnEncoding | X509AsnEncoding;
+    para.MsgEncodingType = Pkcs7AsnEncoding | X509AsnEncoding;
     para.SigningCertificate = certContext;
 
     if (detached)
@@ -587,10 +586,10 @@ internal sealed class NativeCrypto
     }
 
     para.Certificates = certArray;
-    para.DetachedFlag = 0;
+    para.AuthAttrCount = 0;
+    para.AuthAttributes = System.IntPtr.Zero;
+    para.UnauthAttrCount = 0;
     para.UnauthAttributes = System.IntPtr.Zero;
-    para.Padding = 0;
-    para.Extra = System.IntPtr.Zero;
     System.IntPtr attrValuePtr = System.IntPtr.Zero;
     System.IntPtr attrPtr = System.IntPtr.Zero;
     System.IntPtr encodedTime = System.IntPtr.Zero;
@@ -625,10 +624,9 @@ internal sealed class NativeCrypto
       encodedTime = System.Runtime.InteropServices.Marshal.AllocHGlobal((int)encodedLength + 1);
       encoded = CryptEncodeObject(Pkcs7AsnEncoding | X509AsnEncoding, oidPtr, fileTimePtr, encodedTime, ref encodedLength);
       System.Runtime.InteropServices.Marshal.FreeHGlobal(fileTimePtr);
-      // This is set to 1 only on the path that builds the single signing-time attribute, together
-      // with UnauthAttributes. Without a signing time it stays 0 and the attribute pointer stays
-      // zero.
-      para.DetachedFlag = 1;
+      // The signing time is the one authenticated attribute, set together with AuthAttributes.
+      // Without a signing time the count stays 0 and the attribute pointer stays zero.
+      para.AuthAttrCount = 1;
       NativeCrypto.AttributeValue attrValue = default(NativeCrypto.AttributeValue);
       attrValue.Size = (int)encodedLength;
       attrValue.Data = encodedTime;
@@ -642,13 +640,13 @@ internal sealed class NativeCrypto
       attr.Values = attrValuePtr;
       attrPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(System.Runtime.InteropServices.Marshal.SizeOf(typeof(NativeCrypto.Attribute)));
       System.Runtime.InteropServices.Marshal.StructureToPtr(attr, attrPtr, true);
-      para.UnauthAttributes = attrPtr;
+      para.AuthAttributes = attrPtr;
     }
 
-    para.Flags2 = 0;
-    para.Reserved2 = 0;
-    para.Extra2 = 0;
-    para.Reserved = System.IntPtr.Zero;
+    para.InnerContentType = 0;
+    para.CrlCount = 0;
+    para.Flags = 0;
+    para.HashAuxInfo = System.IntPtr.Zero;
     System.IntPtr dataPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(data.Length);
     System.Runtime.InteropServices.Marshal.Copy(data, 0, dataPtr, data.Length);
     System.IntPtr[] dataPtrs = new System.IntPtr[1] { dataPtr };
