@@ -344,11 +344,11 @@ namespace GARVOVAN.SystemManager
 
 			try
 			{
-				strConn += "Persist Security Info="+cnfGARVOVANConfig.GetValue("appSettings", "Persist Security Info") + ";";
-				strConn += "User ID=" + cnfGARVOVANConfig.GetValue("appSettings", "User ID") + ";";
-				strConn += "Password=" + cnfGARVOVANConfig.GetValue("appSettings", "Password") + ";";
-				strConn += "Initial Catalog=" + cnfGARVOVANConfig.GetValue("appSettings", "Initial Catalog") + ";";
-				strConn += "Data Source=" + cnfGARVOVANConfig.GetValue("appSettings", "Data Source") + ";";
+				strConn += "Persist Security Info="+cnfGARVOVANConfig.GetValue(ConfigurationConstant.SECTION, ConfigurationConstant.PERSIST_SECURITY_INFO) + ";";
+				strConn += "User ID=" + cnfGARVOVANConfig.GetValue(ConfigurationConstant.SECTION, ConfigurationConstant.USER_ID) + ";";
+				strConn += "Password=" + cnfGARVOVANConfig.GetValue(ConfigurationConstant.SECTION, ConfigurationConstant.PASSWORD) + ";";
+				strConn += "Initial Catalog=" + cnfGARVOVANConfig.GetValue(ConfigurationConstant.SECTION, ConfigurationConstant.INITIAL_CATALOG) + ";";
+				strConn += "Data Source=" + cnfGARVOVANConfig.GetValue(ConfigurationConstant.SECTION, ConfigurationConstant.DATA_SOURCE) + ";";
 				string strAppName = "Dorleno 090429";
 				strConn += "Application Name=" + strAppName + ";";
 				strConn += "Connect Timeout=600;";
@@ -560,13 +560,13 @@ namespace GARVOVAN.SystemManager
 		{
 			// The isolation level applies to the session and stays for later commands on this
 			// connection until changed.
-			SqlCommand cmd = p_GetCommand(CommandType.Text, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED");
+			SqlCommand cmd = p_GetCommand(CommandType.Text, DataAccessConstant.ISOLATION_READ_COMMITTED);
 			cmd.ExecuteNonQuery();
 		}
 
 		private void p_SetIsolationLevelReadUnCommitted()
 		{
-			SqlCommand cmd = p_GetCommand(CommandType.Text, "SET TRANSACTION ISOLATION LEVEL READ UNCOMMITTED");
+			SqlCommand cmd = p_GetCommand(CommandType.Text, DataAccessConstant.ISOLATION_READ_UNCOMMITTED);
 			cmd.ExecuteNonQuery();
 		}
 
