@@ -499,7 +499,6 @@ Public Class EnhancedDataGrid
         ' Construct and add the column styles.
         For Each col As DataColumn In dtbSource.Columns
             Dim DataGridColumnStyle As Object
-            Dim colType As String = col.DataType.ToString
             If col.DataType Is Type.GetType("System.Boolean") Then
                 autoBooleanColumnTableStyle = New DataGridBoolColumn
                 With autoBooleanColumnTableStyle
