@@ -601,20 +601,10 @@ Public Class DropDownTableButton
                         Throw New Exception("If ""Empty When Load"" set to TRUE, you must set DataObject to the related SqlCommand.")
                     Else
                         Dim cmd As SqlClient.SqlCommand = m_objfrmDataGrid.m_DataObject
-                        ' The unrewritten text is saved first, because the command changed on the
-                        ' next line is the same object held as DataObject.
+                        ' The pop-up's searches start again from this text.
                         m_objfrmDataGrid.m_strOriginalCmdTxt = cmd.CommandText
-                        ' Rewrites every "SELECT" in the text, matched case-sensitively, so the
-                        ' query returns only its schema. For example, "SELECT ID, Description FROM
-                        ' T" becomes "SELECT TOP 0 ID, Description FROM T", and the grid shows
-                        ' empty columns.
-                        cmd.CommandText = m_objfrmDataGrid.m_strOriginalCmdTxt.Replace("SELECT", "SELECT TOP 0")
-                        Dim adp As New SqlClient.SqlDataAdapter(cmd)
-                        Dim dt As New DataTable
-                        adp.Fill(dt)
-                        cmd.CommandText = m_objfrmDataGrid.m_strOriginalCmdTxt
                         ' Goes through the DataSource property, which routes by Type.
-                        sender.DataSource = dt
+                        sender.DataSource = FillSchemaOnly(cmd)
                     End If
                 End If
             End If
@@ -648,12 +638,7 @@ Public Class DropDownTableButton
                         Else
                             Dim cmd As SqlClient.SqlCommand = m_objfrmTreeView.m_DataObject
                             m_objfrmTreeView.m_strOriginalCmdTxt = cmd.CommandText
-                            cmd.CommandText = m_objfrmTreeView.m_strOriginalCmdTxt.Replace("SELECT", "SELECT TOP 0")
-                            Dim adp As New SqlClient.SqlDataAdapter(cmd)
-                            Dim dt As New DataTable
-                            adp.Fill(dt)
-                            cmd.CommandText = m_objfrmTreeView.m_strOriginalCmdTxt
-                            sender.DataSource = dt
+                            sender.DataSource = FillSchemaOnly(cmd)
                         End If
                     End If
                 End If

@@ -509,9 +509,6 @@ Public Class EnhancedDataGridTextColumn
     ''' reloads an empty table from DataObject on every click.
     ''' </summary>
     Friend Sub PerformClick(ByVal sender As EnhancedDataGridTextColumn)
-        Dim sqlAdapter As SqlDataAdapter
-        Dim dtTemp As DataTable
-
         If Not EmptyWhenLoad Then
             RaiseEvent BeforeClick(sender)
         Else
@@ -524,17 +521,7 @@ Public Class EnhancedDataGridTextColumn
             ' The text is kept before it is rewritten, and the popup forms receive it through
             ' m_strOriginalCmdTxt.
             m_strOriginalCmdTxt = DataObject.CommandText
-            ' Loads only the schema. "SELECT a FROM t" becomes "SELECT TOP 0 a FROM t", which
-            ' gives the columns and no rows. The replace is case-sensitive and applies to every
-            ' "SELECT" in the text.
-            DataObject.CommandText = m_strOriginalCmdTxt.Replace("SELECT", "SELECT TOP 0")
-            sqlAdapter = New SqlDataAdapter(DataObject)
-            dtTemp = New DataTable()
-            sqlAdapter.Fill(dtTemp)
-            ' The command gets its text back, so the next click rewrites the original again.
-            DataObject.CommandText = m_strOriginalCmdTxt
-
-            sender.DataSource = dtTemp
+            sender.DataSource = FillSchemaOnly(DataObject)
         End If
     End Sub
 

@@ -5,6 +5,22 @@ Imports System.Data
 Module modDataGrid
 
     ''' <summary>
+    ''' EmptyWhenLoad's first load: runs cmd with every "SELECT" rewritten, matched
+    ''' case-sensitively, as "SELECT TOP 0", so "SELECT ID, Description FROM T" gives the columns and
+    ''' no rows. The command then gets its own text back, so the next click rewrites the original
+    ''' again.
+    ''' </summary>
+    Friend Function FillSchemaOnly(ByVal cmd As SqlClient.SqlCommand) As DataTable
+        Dim strCommandText As String = cmd.CommandText
+        Dim dt As New DataTable
+        cmd.CommandText = strCommandText.Replace("SELECT", "SELECT TOP 0")
+        Dim adp As New SqlClient.SqlDataAdapter(cmd)
+        adp.Fill(dt)
+        cmd.CommandText = strCommandText
+        Return dt
+    End Function
+
+    ''' <summary>
     ''' Go To Main of the grid and tree pop-ups: opens the form whose full type name is
     ''' m_strMainForm as an MDI child of m_objParentForm.
     ''' </summary>
