@@ -262,12 +262,7 @@ namespace GARVOVAN.SystemManager
 			try
 			{
 				cmd.CommandText = p_GenerateDeleteCommandString(strTableName);
-				foreach (Parameter ParameterItem in m_ParameterList)
-				{
-					// Only key parameters are bound, matching the WHERE clause.
-					if (ParameterItem.isKey)
-						cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
-				}
+				p_AddKeyParameters(cmd);
 			}
 			catch (Exception ex) { throw ex; }
 			finally { m_ParameterList.Clear();}
@@ -282,11 +277,7 @@ namespace GARVOVAN.SystemManager
 			try
 			{
 				cmd.CommandText = p_GenerateSelectCommandString(strTableName, true);
-				foreach (Parameter ParameterItem in m_ParameterList)
-				{
-					if (ParameterItem.isKey)
-						cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
-				}
+				p_AddKeyParameters(cmd);
 			}
 			catch (Exception ex) { throw ex; }
 			finally { m_ParameterList.Clear(); }
@@ -506,6 +497,18 @@ namespace GARVOVAN.SystemManager
 			NewParameter.SetValue = SetValue;
 			NewParameter.isKey = isPrimaryKey;
 			m_ParameterList.Add(NewParameter);
+		}
+
+		/// <summary>
+		/// Only key parameters are bound, matching the WHERE clause built from them.
+		/// </summary>
+		private void p_AddKeyParameters(SqlCommand cmd)
+		{
+			foreach (Parameter ParameterItem in m_ParameterList)
+			{
+				if (ParameterItem.isKey)
+					cmd.Parameters.AddWithValue(ParameterItem.Name, ParameterItem.SetValue);
+			}
 		}
 
 		private DateTime p_GetCurrentDateTime()
