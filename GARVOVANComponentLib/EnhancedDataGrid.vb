@@ -1024,16 +1024,11 @@ Public Class EnhancedDataGrid
     Private Sub OnListChanged(ByVal sender As Object, ByVal args As System.ComponentModel.ListChangedEventArgs)
         If args.ListChangedType = System.ComponentModel.ListChangedType.ItemDeleted Then
             'Force deletions to be committed immediately (so that what's shown by datagrid is in-sync)
-            ' Only deleted rows are committed; other pending inserts and edits stay pending.
-            If TypeOf (Me.DataSource) Is DataTable Then
-                For Each drDeleted As DataRow In CType(Me.DataSource, DataTable).Select("", "", DataViewRowState.Deleted)
-                    drDeleted.AcceptChanges()
-                Next
-            ElseIf TypeOf (Me.DataSource) Is DataView Then
-                For Each drDeleted As DataRow In CType(Me.DataSource, DataView).Table.Select("", "", DataViewRowState.Deleted)
-                    drDeleted.AcceptChanges()
-                Next
-            End If
+            ' Only deleted rows are committed; other pending inserts and edits stay pending. The
+            ' view that raised this is the bound one, whose Table is the source table either way.
+            For Each drDeleted As DataRow In m_dvSource.Table.Select("", "", DataViewRowState.Deleted)
+                drDeleted.AcceptChanges()
+            Next
         End If
         If args.ListChangedType = System.ComponentModel.ListChangedType.ItemChanged Then 'might not be needed (unless someone calls BindingContext.Item().EndEdit()) - most of the time, when you stop editting, this should be called, so the ListChanged gets fired.
             'Must take care that if the change is caused by us calling BeginEdit() on the datarowview
