@@ -232,7 +232,6 @@ Public Class frmDataGrid
                     ' with LIKE.
                     dTable.DefaultView.RowFilter = "[" & strColumnName & "] LIKE '" & strText & "'"
                 Else
-                    dTable.DefaultView.RowFilter = String.Empty
                     bolSearch = False
                     For intIndex = 0 To dTable.DefaultView.Count - 1
                         ' Text without such a wildcard is matched exactly, trimmed and
@@ -255,8 +254,6 @@ Public Class frmDataGrid
                         ddtb.RelatedControl.Text = String.Empty
                     End If
                 End If
-            Else
-                dTable.DefaultView.RowFilter = String.Empty
             End If
         Else
             If Not m_RelatedControl.Text.Trim = String.Empty Then
@@ -264,7 +261,6 @@ Public Class frmDataGrid
                 If p_IsStartOrEndWithWildCharacter(m_RelatedControl.Text.Trim) Then
                     dTable.DefaultView.RowFilter = "[" & strColumnName & "] LIKE '" & strText & "'"
                 Else
-                    dTable.DefaultView.RowFilter = String.Empty
                     bolSearch = False
                     For intIndex = 0 To dTable.DefaultView.Count - 1
                         If dTable.DefaultView.Item(intIndex).Item(0).ToString.ToUpper.Trim = m_RelatedControl.Text.ToUpper.Trim Then
@@ -283,8 +279,6 @@ Public Class frmDataGrid
                         m_RelatedControl.Text = String.Empty
                     End If
                 End If
-            Else
-                dTable.DefaultView.RowFilter = String.Empty
             End If
         End If
     End Sub
